@@ -1,0 +1,8 @@
+namespace SolidEdgeFramework_VALRETIA
+{
+    using System.Runtime.InteropServices;
+    
+    
+    [ComVisible(false)]
+    public delegate void ISEhDCDisplayEvents_EndDisplayEventHandler();
+}

@@ -1,0 +1,8 @@
+namespace SolidEdgeFramework_VALRETIA
+{
+    public enum UploadType
+    {
+        DeepUploadType,
+        ShallowUploadType
+    }
+}
