@@ -129,7 +129,7 @@ Namespace Geometry
          Dim c, r As Short
          Dim sVal As New System.Text.StringBuilder
          If Multiline Then
-            sVal = New Text.StringBuilder
+            sVal = New System.Text.StringBuilder
             'Get maximum element length
             Dim i As Integer = 0
             For r = 0 To 3

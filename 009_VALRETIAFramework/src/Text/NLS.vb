@@ -454,7 +454,7 @@ Namespace Text
                     Try
                         Dim fi As FileInfo
                         ' If several files match, the last one enumerated wins.
-                        For Each s As String In Directory.GetFiles(Path, LangSearchFileString(Appl, Culture), SearchOption.TopDirectoryOnly)
+                        For Each s As String In Directory.GetFiles(Path, LangSearchFileString(Appl, Culture), System.IO.SearchOption.TopDirectoryOnly)
                             fi = New FileInfo(s)
                             GetLangFilename = fi.Name
                             ' Takes the five characters before ".txt", e.g. "A04_lan_en-GB.txt"
