@@ -1,4 +1,4 @@
-Imports SolidEdgeConstants_VALRETIA
+﻿Imports SolidEdgeConstants_VALRETIA
 Imports SolidEdgeFramework_VALRETIA
 Imports SolidEdgeFrameworkSupport_VALRETIA
 
@@ -43,8 +43,26 @@ Module ToolBase
 
     ' Form floating 
     ' http://www.vbforums.com/archive/index.php/t-665066.html
-    Private Declare Auto Function SetParent Lib "user32.dll" (ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
-    Private Declare Function GetWindowRect Lib "user32.dll" (ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
+    Private Declare Auto Function SetParentNative Lib "user32.dll" Alias "SetParent" (ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
+    Private Declare Function GetWindowRectNative Lib "user32.dll" Alias "GetWindowRect" (ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
+
+    ' The user32 calls exist on Windows only; elsewhere the form stays a top-level window and the
+    ' application window reports no rectangle (0), so the default position is taken.
+    Private Function SetParent(ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
+        Try
+            Return SetParentNative(hWndChild, hWndNewParent)
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return 0
+        End Try
+    End Function
+
+    Private Function GetWindowRect(ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
+        Try
+            Return GetWindowRectNative(hwnd, lpRect)
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return 0
+        End Try
+    End Function
 
 #Region "Funktionsdefinitionen"
 
@@ -254,7 +272,7 @@ Module ToolBase
     ''' </summary>
     Friend Sub ReleaseCOM(ByVal this As Object)
 
-        If Not this Is Nothing Then
+        If Not this Is Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(this) Then
             System.Runtime.InteropServices.Marshal.ReleaseComObject(this)
             this = Nothing
         End If

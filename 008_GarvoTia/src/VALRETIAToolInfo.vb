@@ -10,14 +10,14 @@ Imports SolidEdgeFramework_VALRETIA
 ''' replaced by language file strings once a language is set.
 ''' </summary>
 Public Class VALRETIAToolInfo
-    Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo
+    Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo
 
     Private m_ToolName As String = MY_NAME
     Private m_ToolDescription As String = MY_DESC
     Private m_Nls As VALRETIA.Framework.Text.NLS
     Private m_culture As String
 
-    Public Function GetLanguage() As String Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetLanguage
+    Public Function GetLanguage() As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetLanguage
 
         ' The first call loads the default language; later calls return the culture last set.
         If m_Nls Is Nothing Then
@@ -29,7 +29,7 @@ Public Class VALRETIAToolInfo
 
     End Function
 
-    Public Sub SetLanguage(ByVal Language As String) Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.SetLanguage
+    Public Sub SetLanguage(ByVal Language As String) Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.SetLanguage
 
         ' The language object is created on first use, so SetLanguage may come before
         ' GetLanguage.
@@ -41,38 +41,38 @@ Public Class VALRETIAToolInfo
 
     End Sub
 
-    Public Function GetToolShortName() As String Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolShortName
+    Public Function GetToolShortName() As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolShortName
 
         GetToolShortName = MY_SHORT_NAME
 
     End Function
 
-    Public Function GetToolName() As String Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolName
+    Public Function GetToolName() As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolName
 
         GetToolName = m_ToolName
 
     End Function
 
-    Public Function GetToolDescription() As String Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolDescription
+    Public Function GetToolDescription() As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolDescription
 
         GetToolDescription = m_ToolDescription
 
     End Function
 
-    Public Function GetToolIndex() As Integer Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolIndex
+    Public Function GetToolIndex() As Integer Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolIndex
 
         'Return the index of the toolbar button below the VALRETIA logo starting with 2 (Register: 10.1.x.x.x.Tools.[Index])
         GetToolIndex = MY_TOOL_INDEX
 
     End Function
 
-    Public Function GetToolKey() As String Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolKey
+    Public Function GetToolKey() As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolKey
 
         GetToolKey = MY_TOOL_UID
 
     End Function
 
-    Public Function GetToolSEVersion() As Integer Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolSEVersion
+    Public Function GetToolSEVersion() As Integer Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolSEVersion
 
         GetToolSEVersion = MY_SE_VERSION
 
