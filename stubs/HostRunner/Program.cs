@@ -33,12 +33,18 @@ namespace HostRunner
         private static readonly Queue<DialogResult> Answers = new Queue<DialogResult>();
         private static SEStandIn.Application _app;
 
-        /// <summary>Extra user actions that other parts of the runner handle; true when handled.</summary>
+        /// <summary>
+        /// Extra user actions (verb, argument; true when handled). Other files of the runner add
+        /// theirs in a static method named Register...Actions, which Main calls.
+        /// </summary>
         private static readonly List<Func<string, string, bool>> ActionHandlers = new List<Func<string, string, bool>>();
 
         [STAThread]
         public static int Main(string[] args)
         {
+            foreach (var m in typeof(Program).GetMethods(BindingFlags.Static | BindingFlags.NonPublic | BindingFlags.Public)
+                         .Where(m => m.Name.StartsWith("Register") && m.Name.EndsWith("Actions")))
+                m.Invoke(null, null);
             try { return Run(args); }
             catch (Exception ex)
             {

@@ -22,6 +22,7 @@ namespace SolidEdgeDraft_VALRETIA
     {
         Sheet ActiveSheet { get; }
         Sheets Sheets { get; }
+        LinearStyles LinearStyles { get; }
     }
 
     [ComImport, Guid("7B3F52D2-2D3C-4F6F-AD12-7C8011000002"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
