@@ -15,7 +15,7 @@ namespace SEStandIn
     {
         public KindAttribute(string name) { Name = name; }
         public string Name { get; private set; }
-        /// <summary>For a container kind: 1 = child of the document, 2 = child of a sheet.</summary>
+        /// <summary>1 = child of the document (wherever its line stands), 2 = child of a sheet; 0 = of the container read last.</summary>
         public int Level { get; set; }
     }
 

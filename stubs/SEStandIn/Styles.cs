@@ -1,12 +1,13 @@
 // Part of the SE stand-in (stubs/SEStandIn): Solid Edge is a host program and is not rebuilt.
-// A document's line styles: "style name=Visible width=0.00035" lines; the active style is the
-// one new geometry is drawn with ("style ... active=1").
+// A document's line styles: "style name=Visible width=0.00035" lines, which belong to the document
+// wherever they stand; the active style is the one new geometry is drawn with ("active=1").
+// Making a style active that doesn't exist fails, as in Solid Edge.
 namespace SEStandIn
 {
     using System.Linq;
     using FW = SolidEdgeFramework_VALRETIA;
 
-    [Kind("style")]
+    [Kind("style", Level = 1)]
     public partial class LinearStyle : Element, FW.LinearStyle
     {
         public double Width { get; set; } = 0.00035;
@@ -25,7 +26,11 @@ namespace SEStandIn
         public string Active
         {
             get { var a = Holder.Of<LinearStyle>().FirstOrDefault(s => s.IsActive); return a == null ? "" : a.Name; }
-            set { foreach (var s in Holder.Of<LinearStyle>()) s.IsActive = s.Name == value; }
+            set
+            {
+                if (!Holder.Of<LinearStyle>().Any(s => s.Name == value)) throw new System.ArgumentException("No line style named " + value);
+                foreach (var s in Holder.Of<LinearStyle>()) s.IsActive = s.Name == value;
+            }
         }
 
         /// <summary>A new style named Name, copied from the style named Parent.</summary>
