@@ -43,8 +43,8 @@ Module ToolBase
         ' --- default all data in registry
         ' --- or use a text file
         ' --- default is an xml text file in the user profile path
-        Opt.PrivateOptType = VALRETIA.Framework.Config.ProgramOptions.OptTypePrivate.XmlFileSerializedOptions
-        If (Opt.PrivateOptType = VALRETIA.Framework.Config.ProgramOptions.OptTypePrivate.RegistryOptions) Then
+        Opt.PrivateOptType = VALRETIA.Framework.Config.ProgramOptions.OptTypePrivate.OptTypeXML
+        If (Opt.PrivateOptType = VALRETIA.Framework.Config.ProgramOptions.OptTypePrivate.OptTypeReg) Then
             Opt.PrivatePath = ToolBase.PRIVATE_REG_SUB_PATH
             ' use after private options to export or save as text
             Dim NewPath As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ToolBase.PRIVATE_CONFIG_FILE_SUB_PATH)
@@ -145,9 +145,8 @@ Module ToolBase
     ' Freigeben von Com-Objekt
     ' 
     Friend Sub ReleaseCOM(ByVal this As Object)
-        ' Nothing is skipped. ReleaseComObject throws ArgumentException for objects that are not
-        ' COM objects.
-        If Not this Is Nothing Then
+        ' Only COM objects are released; ReleaseComObject throws ArgumentException for others.
+        If Not this Is Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(this) Then
             System.Runtime.InteropServices.Marshal.ReleaseComObject(this)
             this = Nothing
         End If

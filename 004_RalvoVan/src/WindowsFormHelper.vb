@@ -43,20 +43,54 @@ Friend NotInheritable Class WindowsFormHelper
 
 
     <System.Runtime.InteropServices.DllImportAttribute("user32.dll", EntryPoint:="GetForegroundWindow", SetLastError:=True)> _
-    Private Shared Function GetForegroundWindow() As IntPtr
+    Private Shared Function GetForegroundWindowNative() As IntPtr
     End Function
 
     <System.Runtime.InteropServices.DllImportAttribute("user32.dll", EntryPoint:="SetParent", CharSet:=CharSet.Auto, SetLastError:=True)> _
-    Private Shared Function SetParent(ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
+    Private Shared Function SetParentNative(ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
     End Function
 
     <System.Runtime.InteropServices.DllImportAttribute("user32.dll", EntryPoint:="GetWindowRect", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-    Private Shared Function GetWindowRect(ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
+    Private Shared Function GetWindowRectNative(ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
     End Function
 
 
     <System.Runtime.InteropServices.DllImportAttribute("user32.dll", EntryPoint:="GetWindowInfo", SetLastError:=True)>
+    Private Shared Function GetWindowInfoNative(hWnd As System.IntPtr, ByRef pwi As WINDOWINFO) As Boolean
+    End Function
+
+    ' The user32 calls exist on Windows only; elsewhere the form stays a top-level window and
+    ' window rectangles are empty, so the stored or default position is taken.
+    Private Shared Function GetForegroundWindow() As IntPtr
+        Try
+            Return GetForegroundWindowNative()
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return IntPtr.Zero
+        End Try
+    End Function
+
+    Private Shared Function SetParent(ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
+        Try
+            Return SetParentNative(hWndChild, hWndNewParent)
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return 0
+        End Try
+    End Function
+
+    Private Shared Function GetWindowRect(ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
+        Try
+            Return GetWindowRectNative(hwnd, lpRect)
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return 0
+        End Try
+    End Function
+
     Private Shared Function GetWindowInfo(hWnd As System.IntPtr, ByRef pwi As WINDOWINFO) As Boolean
+        Try
+            Return GetWindowInfoNative(hWnd, pwi)
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return False
+        End Try
     End Function
 
     ''' <summary>

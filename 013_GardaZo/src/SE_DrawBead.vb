@@ -94,7 +94,7 @@ Module SE_DrawBead
     Private m_pArrowEndLeft2 As Geometry.Point2D
     Private m_pArrowEndRight2 As Geometry.Point2D
 
-    Public Const UnitDistance As SolidEdgeConstants_VALRETIA.UnitTypeConstants = SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance
+    Public Const UnitDistance As SolidEdgeFramework_VALRETIA.UnitTypeConstants = SolidEdgeFramework_VALRETIA.UnitTypeConstants.igUnitDistance
 
     ''' <summary>
     ''' IsArcInBeadGroup only checks that a group name starts with this text, and DrawBead
@@ -175,25 +175,25 @@ Module SE_DrawBead
     Public Sub ReleaseObjects()
         If Not m_oArrow1 Is Nothing Then
             m_oArrow1.Delete()
-            Marshal.ReleaseComObject(m_oArrow1)
+            ReleaseCOM(m_oArrow1)
             m_oArrow1 = Nothing
         End If
 
         If Not m_oArrow2 Is Nothing Then
             m_oArrow2.Delete()
-            Marshal.ReleaseComObject(m_oArrow2)
+            ReleaseCOM(m_oArrow2)
             m_oArrow2 = Nothing
         End If
 
         If Not m_oHighlight1 Is Nothing Then
             m_oHighlight1.Delete()
-            Marshal.ReleaseComObject(m_oHighlight1)
+            ReleaseCOM(m_oHighlight1)
             m_oHighlight1 = Nothing
         End If
 
         If Not m_oHighlight2 Is Nothing Then
             m_oHighlight2.Delete()
-            Marshal.ReleaseComObject(m_oHighlight2)
+            ReleaseCOM(m_oHighlight2)
             m_oHighlight2 = Nothing
         End If
 
@@ -225,30 +225,30 @@ Module SE_DrawBead
 
         If Not m_oArrow1 Is Nothing Then
             m_oArrow1.Delete()
-            Marshal.ReleaseComObject(m_oArrow1)
+            ReleaseCOM(m_oArrow1)
             m_oArrow1 = Nothing
         End If
 
         If Not m_oArrow2 Is Nothing Then
             m_oArrow2.Delete()
-            Marshal.ReleaseComObject(m_oArrow2)
+            ReleaseCOM(m_oArrow2)
             m_oArrow2 = Nothing
         End If
 
         If Not m_oHighlight1 Is Nothing Then
             m_oHighlight1.Delete()
-            Marshal.ReleaseComObject(m_oHighlight1)
+            ReleaseCOM(m_oHighlight1)
             m_oHighlight1 = Nothing
         End If
 
         If Not m_oHighlight2 Is Nothing Then
             m_oHighlight2.Delete()
-            Marshal.ReleaseComObject(m_oHighlight2)
+            ReleaseCOM(m_oHighlight2)
             m_oHighlight2 = Nothing
         End If
 
         If Not m_oSelectedObject Is Nothing Then
-            Marshal.ReleaseComObject(m_oSelectedObject)
+            ReleaseCOM(m_oSelectedObject)
             m_oSelectedObject = Nothing
         End If
 
@@ -268,19 +268,19 @@ Module SE_DrawBead
         Else
             If Not m_oArrow1 Is Nothing Then
                 m_oArrow1.Delete()
-                Marshal.ReleaseComObject(m_oArrow1)
+                ReleaseCOM(m_oArrow1)
                 m_oArrow1 = Nothing
             End If
 
             If Not m_oArrow2 Is Nothing Then
                 m_oArrow2.Delete()
-                Marshal.ReleaseComObject(m_oArrow2)
+                ReleaseCOM(m_oArrow2)
                 m_oArrow2 = Nothing
             End If
 
             If Not m_oHighlight2 Is Nothing Then
                 m_oHighlight2.Delete()
-                Marshal.ReleaseComObject(m_oHighlight2)
+                ReleaseCOM(m_oHighlight2)
                 m_oHighlight2 = Nothing
             End If
         End If
@@ -1274,7 +1274,7 @@ Module SE_DrawBead
 
                 For BeadArc = 0 To m_BeadCount - 1
                     ' Arc i is the first arc shifted by i steps along the line.
-                    oArc(0) = oArcs.AddByCenterStartEnd(pArcCenter.x + (BeadArc * dx), _
+                    oArc(0) = AddBeadArc(oArcs, pArcCenter.x + (BeadArc * dx), _
                                                         pArcCenter.y + (BeadArc * dy), _
                               pDestPoint.x + (BeadArc * dx), _
                                                     pDestPoint.y + (BeadArc * dy), _
@@ -1425,7 +1425,7 @@ Module SE_DrawBead
                     pInnerArcCenter.copy(pArcCenter.RotatePoint(ratio))
 
 
-                    oArc(0) = oArcs.AddByCenterStartEnd(m_pCenter.x + pInnerArcCenter.x, _
+                    oArc(0) = AddBeadArc(oArcs, m_pCenter.x + pInnerArcCenter.x, _
                                         m_pCenter.y + pInnerArcCenter.y, _
                                         m_pCenter.x + pOuterArcStart.x, _
                                         m_pCenter.y + pOuterArcStart.y, _
@@ -1489,7 +1489,7 @@ Module SE_DrawBead
                 pOuterArcEnd.copy(pArcEnd.RotatePoint(dsweepAngle))
                 pInnerArcCenter.copy(pArcCenter.RotatePoint(dsweepAngle))
 
-                oArc(0) = oArcs.AddByCenterStartEnd(m_pCenter.x + pInnerArcCenter.x, _
+                oArc(0) = AddBeadArc(oArcs, m_pCenter.x + pInnerArcCenter.x, _
                                 m_pCenter.y + pInnerArcCenter.y, _
                                 m_pCenter.x + pOuterArcStart.x, _
                                 m_pCenter.y + pOuterArcStart.y, _
@@ -1578,6 +1578,19 @@ Module SE_DrawBead
                 End If
             End If
         End If
+    End Function
+
+    ''' <summary>
+    ''' Adds one bead arc; the points are in the coordinates of the cached geometry, so for an
+    ''' element inside a drawing view they go through ViewToSheet first.
+    ''' </summary>
+    Private Function AddBeadArc(ByVal oArcs As Arcs2d, ByVal xc As Double, ByVal yc As Double, ByVal xs As Double, ByVal ys As Double, ByVal xe As Double, ByVal ye As Double) As Arc2d
+        If m_bObjectInView Then
+            m_oSelectedView.ViewToSheet(xc, yc, xc, yc)
+            m_oSelectedView.ViewToSheet(xs, ys, xs, ys)
+            m_oSelectedView.ViewToSheet(xe, ye, xe, ye)
+        End If
+        Return oArcs.AddByCenterStartEnd(xc, yc, xs, ys, xe, ye)
     End Function
 
     Private Sub dSwap(ByRef a As Double, ByRef b As Double)

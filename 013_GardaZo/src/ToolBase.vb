@@ -47,8 +47,26 @@ Module ToolBase
         Dim Bottom As Integer
     End Structure
 
-    Private Declare Auto Function SetParent Lib "user32.dll" Alias "SetParent" (ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
-    Private Declare Function GetWindowRect Lib "user32.dll" (ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
+    Private Declare Auto Function SetParentNative Lib "user32.dll" Alias "SetParent" (ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
+    Private Declare Function GetWindowRectNative Lib "user32.dll" Alias "GetWindowRect" (ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
+
+    ' The user32 calls exist on Windows only; elsewhere the form stays a top-level window and the
+    ' application window reports no rectangle (0), so the default position is taken.
+    Private Function SetParent(ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
+        Try
+            Return SetParentNative(hWndChild, hWndNewParent)
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return 0
+        End Try
+    End Function
+
+    Private Function GetWindowRect(ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
+        Try
+            Return GetWindowRectNative(hwnd, lpRect)
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return 0
+        End Try
+    End Function
     ''' <summary>
     ''' Module-wide values, set only by a docked SetFormMode call, so they always belong to the form
     ''' docked last.
@@ -242,7 +260,7 @@ Module ToolBase
     '   Procedure Name   : ReleaseCOM
     '
     Friend Sub ReleaseCOM(ByVal this As Object)
-        If Not (this Is Nothing) Then
+        If Not (this Is Nothing) AndAlso System.Runtime.InteropServices.Marshal.IsComObject(this) Then
             ' After the release the caller must not use the object again.
             System.Runtime.InteropServices.Marshal.ReleaseComObject(this)
         End If

@@ -142,7 +142,7 @@ Public Class frmSchweissnaht
 
 	End Sub
 	
-	Private Sub Mouse_MouseClick(ByVal sButton As Short, ByVal sShift As Short, ByVal dX As Double, ByVal dY As Double, ByVal dZ As Double, ByVal pWindowDispatch As Object, ByVal lKeyPointType As Integer, ByVal pGraphicDispatch As Object)
+	Private Sub Mouse_MouseClick(ByVal sButton As Short, ByVal sShift As Short, ByVal dX As Double, ByVal dY As Double, ByVal dZ As Double, ByVal pWindowDispatch As Object, ByVal lKeyPointType As Integer, ByVal pGraphicDispatch As Object) Handles _Mouse.MouseClick
 		
 		' Button value 2 cancels the current pick: back to the start step with the highlight
 		' removed, whatever step was active.
@@ -208,7 +208,7 @@ Public Class frmSchweissnaht
         SetState(_Appl, _Mouse, Me)
 	End Sub
 	
-	Private Sub Mouse_MouseMove(ByVal sButton As Short, ByVal sShift As Short, ByVal dX As Double, ByVal dY As Double, ByVal dZ As Double, ByVal pWindowDispatch As Object, ByVal lKeyPointType As Integer, ByVal pGraphicDispatch As Object)
+	Private Sub Mouse_MouseMove(ByVal sButton As Short, ByVal sShift As Short, ByVal dX As Double, ByVal dY As Double, ByVal dZ As Double, ByVal pWindowDispatch As Object, ByVal lKeyPointType As Integer, ByVal pGraphicDispatch As Object) Handles _Mouse.MouseMove
 		
 		' A preview is only updated while the bead direction is being chosen.
 		If gState = CommandStep.STEP_DIRECTION Then UpdateDirection(CType(_Appl.ActiveDocument, SolidEdgeDraft_VALRETIA.DraftDocument), dX, dY, Me.Text)
