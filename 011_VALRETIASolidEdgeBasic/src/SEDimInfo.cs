@@ -114,7 +114,7 @@ namespace VALRETIA.SolidEdge.Basic
         {
             try
             {
-                _Name = SEDim.get_Name();
+                _Name = SEDim.Name;
                 _DisplayName = SEDim.DisplayName;
                 _SystemName = SEDim.SystemName;
                 _VarTableName = SEDim.VariableTableName;
@@ -356,7 +356,7 @@ namespace VALRETIA.SolidEdge.Basic
 
         private void ReleaseCOM(object thisObject)
         {
-            if (thisObject != null) { Marshal.ReleaseComObject(thisObject); }
+            if (thisObject != null && Marshal.IsComObject(thisObject)) { Marshal.ReleaseComObject(thisObject); }
         }
 
     }

@@ -321,7 +321,7 @@ namespace VALRETIA.SolidEdge.Basic
                     GetAngularTolerance(SEDim);
                 else
                     return;
-            else if (_HasClass)
+            else if (_HasClass || _HasHoleShaftClass)
                 GetLinearClass(SEDim, ClassReadMode);
             else if (_HasTolerance || _HasUserDefinedClass)
                 GetLinearTolerance(SEDim);

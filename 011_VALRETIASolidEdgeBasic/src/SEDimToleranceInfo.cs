@@ -1,4 +1,3 @@
-using Shared.SE;
 using SolidEdgeFrameworkSupport_VALRETIA;
 using System;
 
@@ -478,7 +477,7 @@ namespace VALRETIA.SolidEdge.Basic
             }
             else
             {
-                if (_HasClass)
+                if (_HasClass || _HasHoleShaftClass)
                 {
                     GetLinearClass(SEDim, ClassReadMode);
                 }

@@ -27,7 +27,7 @@ namespace VALRETIA.SolidEdge.Basic
             { _csv = new CsvReader(new StreamReader(this.HolesFileName), false, ';', '\x0014', '\x0014', '\\', ValueTrimmingOptions.UnquotedOnly ^ ValueTrimmingOptions.QuotedOnly, "BeginMetric", "EndMetric"); }
             else if (MeasureSystem == MeasureSystemType.Inch)
             { _csv = new CsvReader(new StreamReader(this.HolesFileName), false, ';', '\x0014', '\x0014', '\\', ValueTrimmingOptions.UnquotedOnly ^ ValueTrimmingOptions.QuotedOnly, "BeginInch", "EndInch"); }
-            else { _csv.Dispose(); _csv = null; return null; }
+            else { _csv?.Dispose(); _csv = null; return null; }
             if (_csv.FieldCount == 5)
             {
                 List<string> LTypes = new List<string>();
@@ -44,7 +44,7 @@ namespace VALRETIA.SolidEdge.Basic
             { _csv = new CsvReader(new StreamReader(this.HolesFileName), false, ';', '\x0014', '\x0014', '\\', ValueTrimmingOptions.UnquotedOnly ^ ValueTrimmingOptions.QuotedOnly, "BeginMetric", "EndMetric"); }
             else if (this.MeasureSystem == MeasureSystemType.Inch)
             { _csv = new CsvReader(new StreamReader(this.HolesFileName), false, ';', '\x0014', '\x0014', '\\', ValueTrimmingOptions.UnquotedOnly ^ ValueTrimmingOptions.QuotedOnly, "BeginInch", "EndInch"); }
-            else { _csv.Dispose(); _csv = null; return null; }
+            else { _csv?.Dispose(); _csv = null; return null; }
             if (_csv.FieldCount == 5)
             {
                 List<string> LClass = new List<string>();

@@ -177,6 +177,7 @@ namespace SEStandIn
 
         internal DisplayData(Dimension d)
         {
+            Dim = d;
             var style = (DimStyle)d.Style;
             _outside = d.TerminatorPosition;
             double dx = d.X2 - d.X1, dy = d.Y2 - d.Y1, len = Math.Sqrt(dx * dx + dy * dy);

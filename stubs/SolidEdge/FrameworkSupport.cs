@@ -25,7 +25,8 @@ namespace SolidEdgeFrameworkSupport_VALRETIA
         igOrdinateAngularDimType = 12, igDimTypeAngularCoordinate = 12,
         igOrdinateParallelDimType = 13,
         igOrdinateRadialDimType = 14,
-        igThicknessDimension = 15
+        igThicknessDimension = 15,
+        igAngular3PointsDim = 16
     }
 
     public enum DimDispTypeConstants
