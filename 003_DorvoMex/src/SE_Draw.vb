@@ -69,7 +69,7 @@ Module SE_Draw
     End Sub
 
     Public Sub ReleaseSELine1()
-        Call StopHighlight()
+        Call Do2DHighlight(Nothing, False)
         Call ReleaseCOM(oSelectedLine1)
         oSelectedLine1 = Nothing
         Call ReleaseCOM(oSelectedDVLine1)
@@ -193,7 +193,8 @@ Module SE_Draw
         GetSelectedObject = False
 
         If CmdStep = RndTan.CommandStep.STEP_FIRST_LINE Then
-            Call ReleaseSEObjects()
+            Call ReleaseSELine1()
+            Call ReleaseSELine2()
         End If
 
         Try
@@ -209,12 +210,12 @@ Module SE_Draw
                     If sectionType = SheetSectionTypeConstants.igViewportSection Then
                         ' The type tested is that of the referenced object, not the Reference
                         ' itself.
-                        seObjectType = oObject.GetType().InvokeMember("Type", Reflection.BindingFlags.GetProperty, Nothing, oObject.object, Nothing)
+                        seObjectType = oObject.object.GetType().InvokeMember("Type", Reflection.BindingFlags.GetProperty, Nothing, oObject.object, Nothing)
                         If seObjectType = ObjectType.igLine2d Then
                             GetSelectedObject = SaveAndHighlight2DLine(oObject, CmdStep)
                         End If
                     ElseIf sectionType = SheetSectionTypeConstants.igDraftSection Then
-                        seObjectType = oObject.GetType().InvokeMember("Type", Reflection.BindingFlags.GetProperty, Nothing, oObject.object, Nothing)
+                        seObjectType = oObject.object.GetType().InvokeMember("Type", Reflection.BindingFlags.GetProperty, Nothing, oObject.object, Nothing)
                         If seObjectType = ObjectType.igDVLine2d Then
                             GetSelectedObject = SaveAndHighlightDVLine(oObject, CmdStep)
                         End If

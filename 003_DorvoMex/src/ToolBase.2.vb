@@ -39,7 +39,7 @@ Partial Module ToolBase
 #End Region
 
     Friend Sub ReleaseCOM(ByVal this As Object)
-        If Not this Is Nothing Then
+        If Not this Is Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(this) Then
             System.Runtime.InteropServices.Marshal.ReleaseComObject(this)
             ' This clears only the ByVal copy, which is why callers set their own field to Nothing
             ' afterwards.

@@ -35,8 +35,6 @@ namespace SEStandIn
     {
         internal Relations2d(Container c) : base(c) { }
 
-        public object Item(object Index) { return ItemOf(Index); }
-
         public object AddKeypoint(object Object1, int KeypointIndex1, object Object2, int KeypointIndex2)
         {
             return Holder.Add(new Relation2d { RelationType = "keypoint", Object1 = NameOf(Object1), Key1 = KeypointIndex1, Object2 = NameOf(Object2), Key2 = KeypointIndex2 });
