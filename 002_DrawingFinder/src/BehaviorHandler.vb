@@ -14,6 +14,7 @@ Friend Class BehaviorHandler
 
     Enum StateResult
         [Continue]
+        OK = [Continue]
         Abort
         [Error]
         NotImplemented

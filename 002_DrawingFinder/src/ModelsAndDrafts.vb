@@ -23,7 +23,7 @@ Public Class ModelsAndDrafts
         _DialogInfo = DInfo
         ' The dialog is always floating, whatever the stored information says.
         _DialogInfo.DialogFloating = True
-        Dim Options As Toolbase.OptionData = CHandler.ToolOptions.PrivateConfig
+        Dim Options As ToolPrivateOptions = CHandler.ToolOptions.PrivateConfig
 
     End Sub
 

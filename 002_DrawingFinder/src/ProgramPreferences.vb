@@ -51,8 +51,8 @@ Friend Class MyProgramOptions
         ' The option types must be set before InitProfiles registers and initializes the
         ' options. SaveToUserUpgradePath copies GlobalOptType from here.
         _Options = New VALRETIA.Framework.Config.ProgramOptions(MY_NAME) With {
-            .GlobalOptType = ProgramOptions.OptTypeGlobal.[Object],
-            .PrivateOptType = ProgramOptions.OptTypePrivate.AllObjects
+            .GlobalOptType = ProgramOptions.OptTypeGlobal.OptTypeXML,
+            .PrivateOptType = ProgramOptions.OptTypePrivate.OptTypeXML
         }
         ' This has to come before InitProfiles, because InitProfiles builds the global file
         ' name from it. An empty path skips global preferences entirely.

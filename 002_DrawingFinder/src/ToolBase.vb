@@ -115,7 +115,7 @@ Friend Module ToolBase
         End Try
     End Function
     Friend Sub ReleaseCOM(ByVal this As Object)
-        If this IsNot Nothing Then
+        If this IsNot Nothing AndAlso Marshal.IsComObject(this) Then
             Marshal.ReleaseComObject(this)
         End If
     End Sub

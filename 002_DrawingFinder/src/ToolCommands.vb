@@ -66,14 +66,14 @@ Friend Class ToolCommands
     Private Function GetLangText(CDef As CommandDefinition, name As String, ByRef FoundError As Boolean) As String
         Dim RCode As Integer
         Dim RTip As String = String.Format("{0}.{1}", CDef.CommandNLSSection, name)
-        Dim RString As String = ToolNls.GetNLString(RTip, RCode)
+        Dim RString As String = VALRETIATool.ToolNls.GetNLString(RTip, RCode)
         FoundError = FoundError Or ShowLangFileError(RCode, RTip)
         Return RString
     End Function
     Private Function GetLangInt(CDef As CommandDefinition, name As String, ByRef FoundError As Boolean) As Integer
         Dim RCode As Integer
         Dim RTip As String = String.Format("{0}.{1}", CDef.CommandNLSSection, name)
-        Dim RInt As Integer = ToolNls.GetNLInt(RTip, RCode)
+        Dim RInt As Integer = VALRETIATool.ToolNls.GetNLInt(RTip, RCode)
         FoundError = FoundError Or ShowLangFileError(RCode, RTip)
         Return RInt
     End Function

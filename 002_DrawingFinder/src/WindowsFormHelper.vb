@@ -7,16 +7,16 @@ Imports System.Runtime.InteropServices
 Friend NotInheritable Class WindowsFormHelper
 #Region "Dlls"
     'Retrieves the active Window
-    <DllImport("user32.dll", SetLastError:=True)> _
-    Private Shared Function GetForegroundWindow() As IntPtr
+    <DllImport("user32.dll", EntryPoint:="GetForegroundWindow", SetLastError:=True)> _
+    Private Shared Function GetForegroundWindowNative() As IntPtr
     End Function
 
     ''' <summary>
     ''' Passing 0 as the new parent makes the form a top-level window again.
     ''' </summary>
-    Private Declare Auto Function SetParent Lib "user32.dll" (ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
+    Private Declare Auto Function SetParentNative Lib "user32.dll" Alias "SetParent" (ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
 
-    Private Declare Function GetWindowRect Lib "user32.dll" (ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
+    Private Declare Function GetWindowRectNative Lib "user32.dll" Alias "GetWindowRect" (ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
     ''' <summary>
     ''' The field order must match the Win32 RECT (left, top, right, bottom). GetWindowRect fills it
     ''' in screen coordinates.
@@ -28,8 +28,42 @@ Friend NotInheritable Class WindowsFormHelper
         Public Bottom As Integer
     End Structure
 
-    <DllImport("user32.dll", SetLastError:=True)> _
+    <DllImport("user32.dll", EntryPoint:="GetWindowInfo", SetLastError:=True)> _
+    Private Shared Function GetWindowInfoNative(hwnd As IntPtr, ByRef pwi As WINDOWINFO) As Boolean
+    End Function
+
+    ' The user32 calls exist on Windows only; elsewhere the form stays a top-level window and
+    ' window rectangles are empty, so the stored or default position is taken.
+    Private Shared Function GetForegroundWindow() As IntPtr
+        Try
+            Return GetForegroundWindowNative()
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return IntPtr.Zero
+        End Try
+    End Function
+
+    Private Shared Function SetParent(ByVal hWndChild As Integer, ByVal hWndNewParent As Integer) As Integer
+        Try
+            Return SetParentNative(hWndChild, hWndNewParent)
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return 0
+        End Try
+    End Function
+
+    Private Shared Function GetWindowRect(ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
+        Try
+            Return GetWindowRectNative(hwnd, lpRect)
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return 0
+        End Try
+    End Function
+
     Private Shared Function GetWindowInfo(hwnd As IntPtr, ByRef pwi As WINDOWINFO) As Boolean
+        Try
+            Return GetWindowInfoNative(hwnd, pwi)
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+            Return False
+        End Try
     End Function
 
     ''' <summary>

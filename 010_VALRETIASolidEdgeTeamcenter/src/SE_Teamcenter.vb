@@ -320,7 +320,7 @@ Public Module SE_Teamcenter
     ''' afterwards.
     ''' </summary>
     Private Sub ReleaseCOM(ByVal this As Object)
-        If this IsNot Nothing Then
+        If this IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(this) Then
             System.Runtime.InteropServices.Marshal.ReleaseComObject(this)
         End If
     End Sub
