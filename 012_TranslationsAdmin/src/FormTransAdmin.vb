@@ -116,15 +116,15 @@ Public Class FormTransAdmin
     End Sub
 
     Private Sub InitLanguageStrings(ByVal MyNLS As NLS)
-        Me.Text = MyNLS.GetNLString("TransAsmForm.FormName")
-        Label1.Text = MyNLS.GetNLString("TransAsmForm.LblCategories")
-        Label2.Text = MyNLS.GetNLString("TransAsmForm.LblLanguages")
+        Me.Text = MyNLS.GetNLString("TransAsmForm.FormName", 0)
+        Label1.Text = MyNLS.GetNLString("TransAsmForm.LblCategories", 0)
+        Label2.Text = MyNLS.GetNLString("TransAsmForm.LblLanguages", 0)
 
-        BtnHelp.Text = MyNLS.GetNLString("TransAsmForm.BtnHelp")
-        BtnSave.Text = MyNLS.GetNLString("TransAsmForm.BtnSave")
-        ExportCategory.Text = MyNLS.GetNLString("TransAsmForm.BtnExportCategory")
-        ExportAll.Text = MyNLS.GetNLString("TransAsmForm.BtnExportAll")
-        ImportExcel.Text = MyNLS.GetNLString("TransAsmForm.BtnImport")
+        BtnHelp.Text = MyNLS.GetNLString("TransAsmForm.BtnHelp", 0)
+        BtnSave.Text = MyNLS.GetNLString("TransAsmForm.BtnSave", 0)
+        ExportCategory.Text = MyNLS.GetNLString("TransAsmForm.BtnExportCategory", 0)
+        ExportAll.Text = MyNLS.GetNLString("TransAsmForm.BtnExportAll", 0)
+        ImportExcel.Text = MyNLS.GetNLString("TransAsmForm.BtnImport", 0)
     End Sub
 
 
@@ -247,15 +247,15 @@ Public Class FormTransAdmin
 
         ' The aspect names must match the property names of the rows from GetTranslationKeyInfo,
         ' or the cells stay empty.
-        nc = New OLVColumn(MyNLS.GetNLString("LanguageKeyList.ColKey"), "Key")
+        nc = New OLVColumn(MyNLS.GetNLString("LanguageKeyList.ColKey", 0), "Key")
         nc.AutoResize(ColumnHeaderAutoResizeStyle.HeaderSize)
         nc.MinimumWidth = 50
         LangKeyList.AllColumns.Add(nc)
-        nc = New OLVColumn(MyNLS.GetNLString("LanguageKeyList.ColTrans"), "Translation")
+        nc = New OLVColumn(MyNLS.GetNLString("LanguageKeyList.ColTrans", 0), "Translation")
         nc.AutoResize(ColumnHeaderAutoResizeStyle.HeaderSize)
         nc.MinimumWidth = 80
         LangKeyList.AllColumns.Add(nc)
-        nc = New OLVColumn(MyNLS.GetNLString("LanguageKeyList.ColLang"), "LangCount")
+        nc = New OLVColumn(MyNLS.GetNLString("LanguageKeyList.ColLang", 0), "LangCount")
         nc.AutoResize(ColumnHeaderAutoResizeStyle.HeaderSize)
         nc.MinimumWidth = 50
         LangKeyList.AllColumns.Add(nc)
@@ -272,7 +272,7 @@ Public Class FormTransAdmin
 
             TranslationList.UseExplorerTheme = True
 
-            TranslationList.AllColumns.Item(0).Text = MyNLs.GetNLString("TranslationList.ColKey")
+            TranslationList.AllColumns.Item(0).Text = MyNLs.GetNLString("TranslationList.ColKey", 0)
             TranslationList.AllColumns.Item(0).IsEditable = False
             TranslationList.AllColumns.Item(1).Text = Translations.Language(PrimLang)
             TranslationList.AllColumns.Item(1).ToolTipText = Translations(PrimLang)
@@ -738,7 +738,7 @@ Public Class FormTransAdmin
                 CultureSource += ", SE: " & SELanguage
             End If
             ' SEInstallData is released as a COM object here, so it is not used after this line.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(SEInstallation)
+            If System.Runtime.InteropServices.Marshal.IsComObject(SEInstallation) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(SEInstallation)
         End If
 
 

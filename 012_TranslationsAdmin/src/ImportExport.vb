@@ -68,7 +68,7 @@ Module ImportExport
                 For Each row As DataRow In table.Rows
                     For i As Integer = 1 To table.Columns.Count - 1
                         ' Empty cells are skipped, so an import never clears an existing text.
-                        If Not String.IsNullOrEmpty(row(i)) Then
+                        If Not String.IsNullOrEmpty(row(i).ToString()) Then
                             ' The table name is the category and row(0) the key. An existing text
                             ' is replaced only when OverwriteTranslations is set.
                             If T.AddTranslation(table.TableName, table.Columns(i).ColumnName, row(0), row(i), OverwriteTranslations) Then

@@ -50,7 +50,7 @@ Public Class NewValuesForm
             Case ValidateType.ValidateKey
                 ' TransEdit must be set for every method except NoValidate, and CurrentCategory
                 ' for keys.
-                valid = TransEdit.ValidKey(TBoxValue1.Text, CurrentCategory, errMsg)
+                valid = Not TBoxValue1.Modified OrElse TransEdit.ValidKey(TBoxValue1.Text, CurrentCategory, errMsg)
             Case Else
                 valid = True
         End Select
