@@ -1,5 +1,6 @@
 // Part of the SE stand-in (stubs/SEStandIn): Solid Edge is a host program and is not rebuilt.
-// A command and its mouse: Start raises Activate, Done ends the command (Terminate); a pick
+// A command and its mouse: Start raises Activate, Done ends the command (Terminate), each
+// bracketed by the application's BeforeCommandRun / AfterCommandRun; a pick
 // raises the mouse events with the element under the picked point that passes the locate filter.
 namespace SEStandIn
 {
@@ -38,6 +39,7 @@ namespace SEStandIn
         {
             Running = true;
             _done = false;
+            _app.Events.RaiseBeforeCommandRun(CommandID);
             if (Activate != null) Activate();
         }
 
@@ -51,6 +53,7 @@ namespace SEStandIn
                 if (!Running) return;
                 Running = false;
                 if (Terminate != null) Terminate();
+                _app.Events.RaiseAfterCommandRun(CommandID);
             }
         }
 
