@@ -101,7 +101,7 @@ Friend NotInheritable Class Preferences
             .PrefsFormLeft = Me.Left
             .PrefsFormWidth = Me.Width
             .PrefsFormHeight = Me.Height
-            CorrectWindowPositions(Me, .PrefsFormTop, .PrefsFormLeft, .PrefsFormWidth, .PrefsFormHeight)
+            WindowsForms.CorrectWindowPositions(Me, .PrefsFormTop, .PrefsFormLeft, .PrefsFormWidth, .PrefsFormHeight)
         End With
         ' User settings are saved on every close, including abort.
         ProgramOptions.SaveMyUserChanges()
@@ -138,7 +138,7 @@ Friend NotInheritable Class Preferences
         'Set maximized form position of active screen
         With ProgramOptions.PrivateConfig()
             ' Stored values pass through CorrectWindowPositions before they are applied.
-            CorrectWindowPositions(Me, .PrefsFormTop, .PrefsFormLeft, .PrefsFormWidth, .PrefsFormHeight)
+            WindowsForms.CorrectWindowPositions(Me, .PrefsFormTop, .PrefsFormLeft, .PrefsFormWidth, .PrefsFormHeight)
             Me.Top = .PrefsFormTop
             Me.Left = .PrefsFormLeft
             Me.Width = .PrefsFormWidth
@@ -172,7 +172,7 @@ Friend NotInheritable Class Preferences
 
         curInfo = Tools.Item(ToolKey)
         Me.Text = MsgNLS.GetNLString("Preferences.PrefTitle", i, curInfo.ToolName)
-        prefpath = curInfo.Item(Tools.GlobalPreferencesPath)
+        prefpath = curInfo.ToolGlobalPrefsFile(Tools.GlobalPreferencesPath)
 
         ' found_defprefpath is True when the tool info holds an entry under the global preferences
         ' path.
@@ -186,8 +186,8 @@ Friend NotInheritable Class Preferences
         and_not_found = prefpath.ToLower.StartsWith(Tools.DefaultGlobalPreferencesPath.ToLower)
 
         _ToolOptions = New ProgramOptions(curInfo.ToolShortName)
-        _ToolOptions.GlobalOptType = VALRETIA.Framework.Config.ProgramOptions.OptTypeGlobal.Standard
-        _ToolOptions.PrivateOptType = VALRETIA.Framework.Config.ProgramOptions.OptTypePrivate.Standard
+        _ToolOptions.GlobalOptType = VALRETIA.Framework.Config.ProgramOptions.OptTypeGlobal.OptTypeXML
+        _ToolOptions.PrivateOptType = VALRETIA.Framework.Config.ProgramOptions.OptTypePrivate.OptTypeXML
 
         ' EditMode is only the starting value; every read-only branch below clears it.
         _EnableSave = EditMode
@@ -209,7 +209,7 @@ Friend NotInheritable Class Preferences
                 ' Falls back to the default file. If it exists, it opens read-only; otherwise only
                 ' a warning with the expected path is shown.
                 defprefpath = prefpath
-                prefpath = curInfo.Item(Tools.DefaultGlobalPreferencesPath)
+                prefpath = curInfo.ToolGlobalPrefsFile(Tools.DefaultGlobalPreferencesPath)
                 found_defprefpath = (prefpath <> "") AndAlso File.Exists(prefpath)
                 If found_defprefpath Then
                     MsgBox(MsgNLS.GetNLString("Preferences.PrefNotFound", i, defprefpath), MsgBoxStyle.Exclamation)
@@ -306,7 +306,7 @@ Friend NotInheritable Class Preferences
                     End Try
 
                     If file_version <> real_version Then
-                        errmsg = errmsg & MsgNLS.GetNLString("Preferences.PrefWrongVersionInfo", i, real_version.ToString, file_version.ToString)
+                        errmsg = errmsg & MsgNLS.GetNLString("Preferences.PrefWrongVersionInfo", 0, real_version.ToString, file_version.ToString)
                     End If
 
                 Next

@@ -1,7 +1,6 @@
 Imports System.Reflection
 Imports System.Text
 Imports Licensing.VALRETIATools_Licenses
-Imports VALRETIA.Framework
 Imports VALRETIA.Framework.Text
 Imports SolidEdgeFramework_VALRETIA
 Imports System.Runtime.InteropServices
@@ -879,7 +878,7 @@ Friend Class SEAddinTools
         Finally
             If SEInstallData IsNot Nothing Then
                 ' In Finally, so the COM object is released on success and on failure alike.
-                Marshal.ReleaseComObject(SEInstallData)
+                If Marshal.IsComObject(SEInstallData) Then Marshal.ReleaseComObject(SEInstallData)
                 SEInstallData = Nothing
             End If
         End Try
@@ -946,7 +945,7 @@ Friend Class SEAddinTools
             Else
                 _CultureSource &= ", SE: " & _CultureSE
             End If
-            If SEInstallData IsNot Nothing Then Marshal.ReleaseComObject(SEInstallData)
+            If SEInstallData IsNot Nothing AndAlso Marshal.IsComObject(SEInstallData) Then Marshal.ReleaseComObject(SEInstallData)
         Catch ex As Exception
         End Try
 

@@ -357,7 +357,7 @@ Public Class ToolInfo
                 ' string. RestoreTableState turns the string back with HexStringToByteArray.
                 .InfoForm1Table1 = GlobalListView.SaveState.ToHexString
                 .InfoForm1Table2 = DataListView.SaveState.ToHexString
-                CorrectWindowPositions(Me, .InfoForm1Top, .InfoForm1Left, .InfoForm1Width, .InfoForm1Height)
+                WindowsForms.CorrectWindowPositions(Me, .InfoForm1Top, .InfoForm1Left, .InfoForm1Width, .InfoForm1Height)
             ElseIf FormType = 2 Then
                 .InfoForm2Top = Me.Top
                 .InfoForm2Left = Me.Left
@@ -365,7 +365,7 @@ Public Class ToolInfo
                 .InfoForm2Height = Me.Height
                 .InfoForm2Table1 = GlobalListView.SaveState.ToHexString
                 .InfoForm2Table2 = DataListView.SaveState.ToHexString
-                CorrectWindowPositions(Me, .InfoForm2Top, .InfoForm2Left, .InfoForm2Width, .InfoForm2Height)
+                WindowsForms.CorrectWindowPositions(Me, .InfoForm2Top, .InfoForm2Left, .InfoForm2Width, .InfoForm2Height)
             End If
         End With
         ProgramOptions.SaveMyUserChanges()
@@ -375,13 +375,13 @@ Public Class ToolInfo
         With ProgramOptions.PrivateConfig
             If FormType = 1 Then
                 ' The stored values are corrected before they are applied to the form.
-                CorrectWindowPositions(Me, .InfoForm1Top, .InfoForm1Left, .InfoForm1Width, .InfoForm1Height)
+                WindowsForms.CorrectWindowPositions(Me, .InfoForm1Top, .InfoForm1Left, .InfoForm1Width, .InfoForm1Height)
                 Me.Top = .InfoForm1Top
                 Me.Left = .InfoForm1Left
                 Me.Width = .InfoForm1Width
                 Me.Height = .InfoForm1Height
             ElseIf FormType = 2 Then
-                CorrectWindowPositions(Me, .InfoForm2Top, .InfoForm2Left, .InfoForm2Width, .InfoForm2Height)
+                WindowsForms.CorrectWindowPositions(Me, .InfoForm2Top, .InfoForm2Left, .InfoForm2Width, .InfoForm2Height)
                 Me.Top = .InfoForm2Top
                 Me.Left = .InfoForm2Left
                 Me.Width = .InfoForm2Width

@@ -51,6 +51,8 @@ Friend Class VALRETIANetwork
                 Dim driveLetter As String = dr.Name.Substring(0, 2)
 
                 'use WINAPI call to retrieve the UNC path associated with drive letter
+                ' mpr.dll exists only on Windows; where it is missing the lookup counts as failed.
+                Try
                 If WNetGetConnection(driveLetter, _
                                  tempPath, _
                                  tempPath.Length) = 0 Then
@@ -61,6 +63,8 @@ Friend Class VALRETIANetwork
                     ' call wrote into.
                     root = root.Remove(root.Length - 1, 1)
                 End If
+                Catch ex As Exception
+                End Try
 
                 'recombine root with rest of path and return
                 Return Recombine(root, d)

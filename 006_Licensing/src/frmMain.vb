@@ -875,7 +875,7 @@ Public Class frmMain
             Case VALRETIATools_Licenses.eLicenseForm.Subscription
                 labLicType.Text = MyNLS.GetNLString("MainForm.LableLicType", NLSErr, {VALRETIALics.LicenseFormName})
                 labVonBis.Text = MyNLS.GetNLString("MainForm.LableLicSubscrDates", NLSErr, {
-                                                   VALRETIALics.LicenseCount,
+                                                   VALRETIALics.LicenseCount.ToString,
                                                    FormatDateTime(VALRETIALics.LicenseValidTo, DateFormat.ShortDate),
                                                    VALRETIALics.DaysToLicenseEnd(Now).ToString})
                 If Now >= VALRETIALics.LicenseValidFrom And Now < VALRETIALics.LicenseValidTo.AddDays(1) Then
@@ -891,7 +891,7 @@ Public Class frmMain
                 labVonBis.Text = ""
                 lvwProducts.Items.Clear()
             Case VALRETIATools_Licenses.eLicenseForm.Undefined
-                labLicType.Text = MyNLS.GetNLString("MainForm.LableNoLicenses", NLSErr, {VALRETIALics.LicenseForm})
+                labLicType.Text = MyNLS.GetNLString("MainForm.LableNoLicenses", NLSErr, {VALRETIALics.LicenseForm.ToString})
                 labVonBis.Text = ""
                 lvwProducts.Items.Clear()
                 Return
@@ -926,14 +926,14 @@ Public Class frmMain
                 ' Licensed rows are listed only while days remain before the license end.
                 If VALRETIALics.DaysToLicenseEnd(Now) > 0 Then
                     For i As Integer = 0 To VALRETIALics.MaxIndex - 1
-                        ITO = VALRETIALics.Item(i)
+                        ITO = VALRETIALics.License(i)
                         Dim ID As Integer
                         ' Entries with an empty LicName are skipped. The row's Tag holds LicIndex,
                         ' which the check handlers use as the tool key.
                         If Not ITO.LicName = "" Then
                             Try
                                 newTool = New ListViewItem(ITO.LicName)
-                                newTool.Tag = VALRETIALics.Item(i).LicIndex
+                                newTool.Tag = VALRETIALics.License(i).LicIndex
                                 ID = ITO.LicIndex
                                 newTool.SubItems.Add(ID.ToString)
                                 ' A licensed index with no matching tool is shown pink and
@@ -956,7 +956,7 @@ Public Class frmMain
                                         newTool.Checked = MyTools.Item(ITO.LicIndex).Enabled
                                     Else
                                         newTool.Checked = False
-                                        newTool.ToolTipText = newTool.ToolTipText & vbNewLine & " " & MyNLS.GetNLString("ToolsInfo.WrongToolVersion", NLSErr, {MyTools.Item(ITO.LicIndex).ToolSEVersion})
+                                        newTool.ToolTipText = newTool.ToolTipText & vbNewLine & " " & MyNLS.GetNLString("ToolsInfo.WrongToolVersion", NLSErr, {MyTools.Item(ITO.LicIndex).ToolSEVersion.ToString})
                                         newTool.ForeColor = Color.Red
                                     End If
                                     newTool.BackColor = Color.LightBlue
@@ -992,7 +992,7 @@ Public Class frmMain
                         If MyTools.SEMainVersion = SEInfo.ToolSEVersion Then
                             newTool.ForeColor = Color.Gray           'cannot check this one, only Preference
                         Else
-                            newTool.ToolTipText = newTool.ToolTipText & vbNewLine & " " & MyNLS.GetNLString("ToolsInfo.WrongToolVersion", NLSErr, {SEInfo.ToolSEVersion})
+                            newTool.ToolTipText = newTool.ToolTipText & vbNewLine & " " & MyNLS.GetNLString("ToolsInfo.WrongToolVersion", NLSErr, {SEInfo.ToolSEVersion.ToString})
                             newTool.ForeColor = Color.Red
                         End If
                         If SETool.LicenseStatus = SEAddinToolInfo.LicenseStatusEnum.LicenseInvalid Then
@@ -1032,7 +1032,7 @@ Public Class frmMain
                     newTool.Checked = MyTools.Item(ID).Enabled
                 Else
                     newTool.Checked = False
-                    newTool.ToolTipText = newTool.ToolTipText & vbNewLine & " " & MyNLS.GetNLString("ToolsInfo.WrongToolVersion", NLSErr, {MyTools.Item(ID).ToolSEVersion})
+                    newTool.ToolTipText = newTool.ToolTipText & vbNewLine & " " & MyNLS.GetNLString("ToolsInfo.WrongToolVersion", NLSErr, {MyTools.Item(ID).ToolSEVersion.ToString})
                     newTool.ForeColor = Color.Red
                 End If
                 lvwProducts.Items.Add(newTool)

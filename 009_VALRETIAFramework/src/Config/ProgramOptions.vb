@@ -309,7 +309,7 @@ Public Class ProgramOptions
             p = System.IO.Path.Combine(_PrivatePath, _ProgName)
             Select Case (_PrivateOptType)
                 Case OptTypePrivate.OptTypeIni : p &= ".INI"
-                Case OptTypePrivate.OptTypeXML : p &= ".XML"
+                Case OptTypePrivate.OptTypeXML : p &= ".xml"
                 Case OptTypePrivate.OptTypeConf : p &= ".Config"
                 Case OptTypePrivate.OptTypeReg : Exit Select
             End Select
