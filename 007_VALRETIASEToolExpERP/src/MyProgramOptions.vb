@@ -100,8 +100,8 @@ Friend Class MyProgramOptions
    ''' and PrefsTransfer stay Nothing, as they also do when the file is missing.
    ''' </summary>
    Private Sub InitProfiles()
-      _Options.GlobalOptType = ProgramOptions.OptTypeGlobal.GlobalGroup
-      _Options.PrivateOptType = ProgramOptions.OptTypePrivate.PrivateUser
+      _Options.GlobalOptType = ProgramOptions.OptTypeGlobal.OptTypeXML
+      _Options.PrivateOptType = ProgramOptions.OptTypePrivate.OptTypeXML
       _PrivateConfig = New ToolPrivateProperties
       _Options.PrivatePath = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\" & PRIVATE_CONFIG_FILE_SUB_PATH
       _Options.AddPrivateOption(_PrivateConfig)
@@ -180,14 +180,14 @@ Friend Class MyProgramOptions
    ''' </summary>
    Private Function LocalText(ByVal MsgKey As String, ByVal DefaultText As String) As String
       If _Localization IsNot Nothing Then
-         Return _Localization.GetNLString(MsgKey)
+         Return _Localization.GetNLString(MsgKey, 0)
       End If
       Return DefaultText
    End Function
 
    Private Function LocalText(ByVal MsgKey As String, ByVal DefaultText As String, ByVal ExText1 As String) As String
       If _Localization IsNot Nothing Then
-         Return _Localization.GetNLString(MsgKey, ExText1)
+         Return _Localization.GetNLString(MsgKey, 0, ExText1)
       End If
       Return String.Format(DefaultText, ExText1)
    End Function

@@ -171,7 +171,7 @@ Public Class OutputFormatter
                         ' per value in that line.
                         _LineCount = 0
                         For Each field In line
-                            outFile.WriteLine(GetNextDataLine(InParser.TConfig.StructureFields, line, _OutOptions.EnableFieldTitles,
+                            outFile.WriteLine(GetNextDataLine(InParser.TConfig.StructureFields, line, _OutOptions.EnableBomTitles,
                                                                         _OutOptions.BomTitleSeparator), True)
                         Next field
                     Next line
@@ -194,14 +194,14 @@ Public Class OutputFormatter
             Dim inFiles As ITransferInputParser = InParser
 
             For Each asm In inFiles.UniqueAsmElementList
-                _outFiles.GetFile(asm.ID).WriteLine(GetDataHeader(_OutOptions.EnableNodeHeader, TOptions.ElementFields, _OutOptions.NodeFieldSeparator), True)
+                _outFiles.GetFile("BOM_" & asm.ID).WriteLine(GetDataHeader(_OutOptions.EnableBomHeader, TOptions.StructureFields, _OutOptions.BomFieldSeparator), True)
                 dataLines = InParser.ReadInputBomValuesForItem(asm)
                 If _OutOptions.OneBomFieldPerLine Then
                     '1 field per line
                     For Each line In dataLines
                         _LineCount = 0
                         For Each field In line
-                            _outFiles.GetFile("BOM_" & asm.ID).WriteLine(GetNextDataLine(InParser.TConfig.StructureFields, line, _OutOptions.EnableFieldTitles,
+                            _outFiles.GetFile("BOM_" & asm.ID).WriteLine(GetNextDataLine(InParser.TConfig.StructureFields, line, _OutOptions.EnableBomTitles,
                                                                         _OutOptions.BomTitleSeparator), True)
                         Next field
                     Next line
@@ -209,7 +209,7 @@ Public Class OutputFormatter
                     '1 line for each BOM line
                     For i = 0 To dataLines.Count - 1
                         _outFiles.GetFile("BOM_" & asm.ID).WriteLine(GetDataInOneLine(InParser.TConfig.StructureFields, dataLines(i),
-                                                                     _OutOptions.BomFieldSeparator), i > 0)
+                                                                     _OutOptions.BomFieldSeparator), True)
                     Next i
                 End If
 
@@ -276,7 +276,7 @@ Public Class OutputFormatter
                 If Not OOptions.OutputGeneralMode = ITransferOutputOptions.eOutputMode.OutputAll Then
                     If OOptions.OutputBomMode = ITransferOutputOptions.eOutputBomMode.SingleStructureFile Then
                         'add one structure file
-                        AddOneStructureFile(outfiles, OOptions.TargetPath, OOptions.NodeFilePattern, oDateTimeStamp, InParser)
+                        AddOneStructureFile(outfiles, OOptions.TargetPath, OOptions.BomFilePattern, oDateTimeStamp, InParser)
                     ElseIf (OOptions.OutputBomMode = ITransferOutputOptions.eOutputBomMode.SeparateStuctureFiles) Then
                         'add one structure file per assembly
                         AddIndividualStructureFiles(outfiles, OOptions.TargetPath, OOptions.BomFilePattern, oDateTimeStamp, InParser)

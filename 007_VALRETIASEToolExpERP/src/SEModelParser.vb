@@ -3,7 +3,6 @@ Imports VALRETIA.Base
 Imports SolEx = SolidEdgePart_VALRETIA
 Imports SolEf = SolidEdgeFramework_VALRETIA
 Imports SolEa = SolidEdgeAssembly_VALRETIA
-Imports VALRETIA.Framework
 
 
 ''' <summary>
@@ -19,7 +18,7 @@ Public Class SEModelParser
     ''' <summary>
     ''' Keyed by document ID. One element per ID, and the first one added wins.
     ''' </summary>
-    Private _NodeElements As Dictionary(Of String, TransferElement)
+    Private _NodeElements As Dictionary(Of String, Framework.Interfaces.ITransferOptions.TransferElement)
 
     'Dictionary for node elements by SE Occurrence elements
     Private _TransferDictByElement As Dictionary(Of OccElementInfo, SETransferElement)
@@ -86,7 +85,7 @@ Public Class SEModelParser
         CreationDate
     End Enum
 
-    ReadOnly Property TConfig As Framework.Interfaces.ITransferOptions Implements Framework.Interfaces.ITransferInputParser.TransferOptions
+    ReadOnly Property TConfig As Framework.Interfaces.ITransferOptions Implements Framework.Interfaces.ITransferInputParser.TConfig
         Get
             Return _TrOptions
         End Get
@@ -238,7 +237,7 @@ Public Class SEModelParser
     ''' - for multiple occurences of same document only the first element is read
     ''' - apply SE filter
     ''' </summary>
-    Public Function ReadInputItems() As Boolean
+    Public Function ReadInputItems() As Boolean Implements Framework.Interfaces.ITransferInputParser.ReadInputItems
 
         Dim errFound As Boolean = False
         Dim node As SETransferElement
@@ -445,11 +444,11 @@ Public Class SEModelParser
         _BomLevelMax = -1
         _ErrText = ""
         _FormatProvider = System.Globalization.CultureInfo.InvariantCulture
-        _NodeElements = New Dictionary(Of String, TransferElement)
+        _NodeElements = New Dictionary(Of String, Framework.Interfaces.ITransferOptions.TransferElement)
         _TransferDictByElement = New Dictionary(Of OccElementInfo, SETransferElement)
         _FailedNodeElements = New List(Of SETransferElement)
         ' This must exist before ReadInputItems adds to it.
-        UniqueAsmElementList = New List(Of TransferElement)
+        UniqueAsmElementList = New List(Of Framework.Interfaces.ITransferOptions.TransferElement)
 
         _FileFields = New List(Of Framework.Interfaces.ITransferOptions.TransferField)
         _PropertyFields = New List(Of Framework.Interfaces.ITransferOptions.TransferField)
@@ -549,7 +548,7 @@ Public Class SEModelParser
     ''' A duplicate means the same ID on a different Fullname. It is recorded as a warning, not
     ''' an error.
     ''' </summary>
-    Private Function IsDuplicateElement(ByVal NodeElement As SETransferElement, ByVal NodesList As Dictionary(Of String, TransferElement))
+    Private Function IsDuplicateElement(ByVal NodeElement As SETransferElement, ByVal NodesList As Dictionary(Of String, Framework.Interfaces.ITransferOptions.TransferElement))
         Dim doubleFile As Boolean = False
         If NodesList.ContainsKey(NodeElement.ID) AndAlso DirectCast(NodesList(NodeElement.ID), SETransferElement).Fullname <> NodeElement.Fullname Then
             Dim msgText As String = GetLocalString("Parse.DuplicateID", "ID {0} in {1} is already used in {2}", NodeElement.ID, NodeElement.Filename, DirectCast(NodesList(NodeElement.ID), SETransferElement).Filename)

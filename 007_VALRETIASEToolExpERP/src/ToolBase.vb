@@ -135,7 +135,7 @@ Module ToolBase
    'do not use a global list.
    Friend Sub ReleaseCOM(ByVal this As Object)
       ' Nothing is skipped, so variables that were never assigned can be passed.
-      If Not (this Is Nothing) Then Marshal.ReleaseComObject(this)
+      If Not (this Is Nothing) AndAlso Marshal.IsComObject(this) Then Marshal.ReleaseComObject(this)
       this = Nothing
    End Sub
 End Module

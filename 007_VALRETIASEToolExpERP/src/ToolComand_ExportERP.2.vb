@@ -13,6 +13,8 @@ Partial Class ToolComand_ExportERP
     ''' runs.
     ''' </summary>
     Private Shared _GetSaveFileName As CmdStepPar
+    ' Left out (PLM_TRANSFER is never defined): these members need another transfer framework (SEFiles, a PLM transfer object, SEParser, TransferOutputFormatterXml, CmdStepListDef, VarValues) that is not part of the suite.
+#If PLM_TRANSFER Then
     ''' <summary>
     ''' The delegate funtion to get the ERP output file full name
     ''' </summary>
@@ -25,12 +27,14 @@ Partial Class ToolComand_ExportERP
     Delegate Function GetSaveFileName(ByVal Idx As Integer, ByVal CmdText As String, _
                    ByVal CmdList As CmdStepListDef.tCmdStepParList, _
                    ByVal VarVals As Framework.VarValues) As String
+#End If
 
     ''' <summary>
     ''' Shared step parameter wrapping Export_ERP. It is set together with _GetSaveFileName in
     ''' InitStepDelegates.
     ''' </summary>
     Private Shared _ExportERP As CmdStepPar
+#If PLM_TRANSFER Then
     ''' <summary>
     ''' The delegate funtion to export the ERP data
     ''' </summary>
@@ -168,4 +172,5 @@ Partial Class ToolComand_ExportERP
     End Function
 
 
+#End If
 End Class

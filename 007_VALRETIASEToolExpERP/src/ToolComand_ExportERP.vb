@@ -5,7 +5,7 @@ Imports SolidEdgeDraft_VALRETIA
 Imports VALRETIA.VALRETIA_SE
 
 'Tool commands attached to the toolbar
-Class ToolComand_ExportERP
+Partial Class ToolComand_ExportERP
    'init the state machine delegates
    Public Shared Sub InitStepDelegates(ByVal StepController As CmdStepController)
 
@@ -30,9 +30,9 @@ Class ToolComand_ExportERP
 
          Case Is > 0
             If Not MyOptions.HasGlobalPrefs Then
-               MsgBox(MyNls.GetNLString("Preferences.NoPreferenceFile") & vbCrLf & MyOptions.GlobalPrefsError)
+               MsgBox(MyNls.GetNLString("Preferences.NoPreferenceFile", 0) & vbCrLf & MyOptions.GlobalPrefsError)
             Else
-               StepController.UserPrompt = AddStatusMessage & MyNls.GetNLString("Parse.DoParse")
+               StepController.UserPrompt = AddStatusMessage & MyNls.GetNLString("Parse.DoParse", 0)
                ' Other document types export nothing but still abort.
                If SEApplication.ActiveDocumentType = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igAssemblyDocument Then
                   SetStatusBar(SEApplication, StepController.UserPrompt)
@@ -87,17 +87,17 @@ Class ToolComand_ExportERP
             Dim Trhandler As New TransferHandler
             If Trhandler.DoTransfer(XMLTReader, MyOptions.PrefsOutput, XMLTWriter) Then
                If MyOptions.PrefsOutput.ShowReadyMessage Then _
-                  MsgBox(MyNls.GetNLString("Output.TransferOK", XMLTReader.TopElement.ID, XMLTReader.ElementList.Count.ToString, XMLTReader.UniqueAsmElementList.Count.ToString))
+                  MsgBox(MyNls.GetNLString("Output.TransferOK", 0, XMLTReader.TopElement.ID, XMLTReader.ElementList.Count.ToString, XMLTReader.UniqueAsmElementList.Count.ToString))
             Else
                ' A failed transfer with an empty ErrText shows no message.
                If Not String.IsNullOrEmpty(XMLTReader.ErrText) Then _
-                  MsgBox(MyNls.GetNLString("Output.TransferError", XMLTReader.ErrText))
+                  MsgBox(MyNls.GetNLString("Output.TransferError", 0, XMLTReader.ErrText))
             End If
          Else
-            MsgBox(MyNls.GetNLString("Output.ParserUndefinedTopElement", XMLTReader.ErrText))
+            MsgBox(MyNls.GetNLString("Output.ParserUndefinedTopElement", 0, XMLTReader.ErrText))
          End If
       Else
-         MsgBox(MyNls.GetNLString("Preferences.Configuration", MyOptions.GlobalPrefsFilename) & vbCrLf & XMLTReader.ErrText)
+         MsgBox(MyNls.GetNLString("Preferences.Configuration", 0, MyOptions.GlobalPrefsFilename) & vbCrLf & XMLTReader.ErrText)
       End If
 
    End Sub
@@ -124,10 +124,10 @@ Class ToolComand_ExportERP
             If MdlLink IsNot Nothing Then
                TransferSEModel(MdlLink.ModelDocument)
             Else
-               MsgBox(MyNls.GetNLString("Parse.ErrNoModelInDraft"), MsgBoxStyle.Exclamation, MyNls.GetNLString("VALRETIATool.ToolName"))
+               MsgBox(MyNls.GetNLString("Parse.ErrNoModelInDraft", 0), MsgBoxStyle.Exclamation, MyNls.GetNLString("VALRETIATool.ToolName", 0))
             End If
          Else
-            MsgBox(MyNls.GetNLString("Parse.ErrNoViewInDraft"), MsgBoxStyle.Exclamation, MyNls.GetNLString("VALRETIATool.ToolName"))
+            MsgBox(MyNls.GetNLString("Parse.ErrNoViewInDraft", 0), MsgBoxStyle.Exclamation, MyNls.GetNLString("VALRETIATool.ToolName", 0))
          End If
       Catch ex As Exception
       End Try

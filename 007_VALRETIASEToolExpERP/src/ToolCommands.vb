@@ -117,11 +117,11 @@ Friend Class ToolCommands
         Select Case RC
             Case 0
                 Return FoundError
-            Case Text.NLS.Result.TokenNotFound
+            Case Text.NLS.NLERR_NO_STRING
                 Txt = "Key: " & Tip & " not found"
-            Case Text.NLS.Result.SubstituteError
+            Case Text.NLS.NLERR_NO_INSERT_VALUE
                 Txt = "Substitute error: " & Tip
-            Case Text.NLS.Result.ValueError
+            Case Text.NLS.NLERR_NO_VALID_NUMBER
                 Txt = "Value error: " & Tip
         End Select
 

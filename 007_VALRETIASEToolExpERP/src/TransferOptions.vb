@@ -1,6 +1,6 @@
 Imports System.Globalization
 Imports VALRETIA.Framework.Interfaces
-Imports VALRETIA.Framework.Interfaces.ITransferOptions
+Imports TransferField = VALRETIA.Framework.Interfaces.ITransferOptions.TransferField
 
 <System.ComponentModel.Category("VALRETIAToolGlobalPreferences")>
 Public Class TransferOptions

@@ -712,7 +712,7 @@ Public NotInheritable Partial Class SEProperties
 	''' Nothing is ignored. A released object must not be used again.
 	''' </summary>
 	Private Shared Sub ReleaseCOM(ByVal this As Object)
-		If Not (this Is Nothing) Then
+		If Not (this Is Nothing) AndAlso System.Runtime.InteropServices.Marshal.IsComObject(this) Then
 			System.Runtime.InteropServices.Marshal.ReleaseComObject(this)
 		End If
 	End Sub

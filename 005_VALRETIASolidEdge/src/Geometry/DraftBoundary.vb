@@ -427,7 +427,7 @@ Namespace Geometry
             Return CompareResult
         End Function
 
-        Private Function CompareHorizontalList(ByVal lineA As Line2d, ByVal lineB As Line2d) As Integer
+        Private Function CompareHorizontalList(ByVal lineA As SolidEdgeFrameworkSupport_VALRETIA.Line2d, ByVal lineB As SolidEdgeFrameworkSupport_VALRETIA.Line2d) As Integer
             Dim CompareResult As Integer = 0
 
             Dim _X1 As Double, _Y1 As Double
@@ -441,7 +441,7 @@ Namespace Geometry
             Return CompareResult
         End Function
 
-        Private Function CompareVerticalList(ByVal lineA As Line2d, ByVal lineB As Line2d) As Integer
+        Private Function CompareVerticalList(ByVal lineA As SolidEdgeFrameworkSupport_VALRETIA.Line2d, ByVal lineB As SolidEdgeFrameworkSupport_VALRETIA.Line2d) As Integer
             Dim CompareResult As Integer = 0
 
             Dim _X1 As Double, _Y1 As Double
@@ -506,7 +506,7 @@ Namespace Geometry
 
 
             Dim datLines As Lines2d = thisSheet.Lines2d
-            Dim actLine As Line2d = Nothing
+            Dim actLine As SolidEdgeFrameworkSupport_VALRETIA.Line2d = Nothing
             Dim IsVertical As Boolean
             Dim IsHorizontal As Boolean
 
@@ -685,13 +685,13 @@ Namespace Geometry
         ''' at the released wrapper and must not be used again.
         ''' </summary>
         Private Sub ReleaseCOM(ByVal this As Object)
-            If this IsNot Nothing Then
+            If this IsNot Nothing AndAlso Marshal.IsComObject(this) Then
                 Marshal.ReleaseComObject(this)
                 this = Nothing
             End If
         End Sub
 
-        Private Sub LineVerticalOrHorizontal(line As Line2d, ByRef IsHorizontal As Boolean, ByRef IsVertical As Boolean)
+        Private Sub LineVerticalOrHorizontal(line As SolidEdgeFrameworkSupport_VALRETIA.Line2d, ByRef IsHorizontal As Boolean, ByRef IsVertical As Boolean)
             IsHorizontal = False
             IsVertical = False
 
@@ -748,7 +748,7 @@ Namespace Geometry
                 l = New Point2D(x1, y1).DistanceBetweenPoints(New Point2D(x2, y2))
             End Sub
 
-            Friend Sub New(SELine As Line2d)
+            Friend Sub New(SELine As SolidEdgeFrameworkSupport_VALRETIA.Line2d)
                 SELine.GetStartPoint(x1, y1)
                 SELine.GetEndPoint(x2, y2)
                 l = SELine.Length

@@ -463,7 +463,7 @@ Public Class SE_2dArea
     End Function
     '
     Private Shared Sub ReleaseCOM(ByVal this As Object)
-        If this IsNot Nothing Then
+        If this IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(this) Then
             ' ReleaseComObject is called only on non-null objects, since it throws on Nothing.
             System.Runtime.InteropServices.Marshal.ReleaseComObject(this)
         End If

@@ -393,7 +393,7 @@ Namespace Model
         ''' assigned.
         ''' </summary>
         Private Shared Sub ReleaseCOM(ByVal this As Object)
-            If this IsNot Nothing Then
+            If this IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(this) Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(this)
             End If
         End Sub

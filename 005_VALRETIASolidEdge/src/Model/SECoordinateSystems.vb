@@ -99,7 +99,7 @@ Namespace Model
                 If oDoc.ModelingMode = SolidEdgePart_VALRETIA.ModelingModeConstants.seModelingModeSynchronous Then oDoc.ModelingMode = SolidEdgePart_VALRETIA.ModelingModeConstants.seModelingModeOrdered
                 ' X is perpendicular to Plane1, Y follows Plane2, and the origin is the edge's
                 ' center key point.
-                oCoordSystem = oCoordSystems.AddByGeometry(SolidEdgePart_VALRETIA.CoordinateSystemFeatureConstants.igXAxis, Plane1, SolidEdgePart_VALRETIA.FeaturePropertyConstants.igPerpendicular, SolidEdgePart_VALRETIA.CoordinateSystemFeatureConstants.igYAxis, Plane2, SolidEdgePart_VALRETIA.FeaturePropertyConstants.igFeature, TargetEdge, SolidEdgeFramework_VALRETIA.KeyPointType.igCenterKeyPoint, 0, 0, 0)
+                oCoordSystem = oCoordSystems.AddByGeometry(SolidEdgePart_VALRETIA.CoordinateSystemFeatureConstants.igXAxis, Plane1, SolidEdgePart_VALRETIA.FeaturePropertyConstants.igPerpendicular, SolidEdgePart_VALRETIA.CoordinateSystemFeatureConstants.igYAxis, Plane2, SolidEdgePart_VALRETIA.FeaturePropertyConstants.igFeature, TargetEdge, SolidEdgeFramework_VALRETIA.KeyPointType.igKeyPointCenter, 0, 0, 0)
 
                 ' The new coordinate system is released in Finally, so the caller gets only the
                 ' success flag.
@@ -286,7 +286,7 @@ Namespace Model
             'Achse zusammen bringen
             Axe1 = CType(Coord1.Axis(Axis), SolidEdgeGeometry_VALRETIA.Edge)
             Plane1 = Coord1.Plane(SearchEnum)
-            Axe2 = CType(Coord1.Axis(Axis), SolidEdgeGeometry_VALRETIA.Edge)
+            Axe2 = CType(Coord2.Axis(Axis), SolidEdgeGeometry_VALRETIA.Edge)
             Plane2 = Coord2.Plane(SearchEnum)
 
             Plane1 = Coord1.Plane(SearchEnum)
@@ -362,7 +362,7 @@ Namespace Model
         ''' Nothing is skipped. Otherwise the runtime wrapper's reference count is decremented.
         ''' </summary>
         Private Shared Sub ReleaseCOM(ByVal this As Object)
-            If Not IsNothing(this) Then
+            If Not IsNothing(this) AndAlso System.Runtime.InteropServices.Marshal.IsComObject(this) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(this)
             End If
         End Sub

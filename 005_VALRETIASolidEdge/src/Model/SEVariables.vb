@@ -286,7 +286,7 @@ Namespace Model
         ''' Nothing is ignored; after ReleaseComObject the passed reference must not be used again.
         ''' </summary>
         Private Shared Sub ReleaseCOM(ByVal this As Object)
-            If Not this Is Nothing Then
+            If Not this Is Nothing AndAlso Marshal.IsComObject(this) Then
                 Marshal.ReleaseComObject(this)
             End If
         End Sub
