@@ -7,7 +7,7 @@
 // - model documents loaded for occurrences and model links (LoadModel): the open document of
 //   that file, else the file read once and kept (not opened in a window: not in Documents);
 // - the application's events (ApplicationEvents: BeforeCommandRun / AfterCommandRun, raised
-//   around each command's run, see Command.002.cs);
+//   around each command's run, see Command.cs);
 // - the PDM object (SolidEdgeTCE): no Teamcenter is connected, so it answers "not managed";
 // - the option "use built-in data management" (off unless set).
 namespace SEStandIn
