@@ -9,6 +9,7 @@ namespace SEStandIn
 {
     using System;
     using System.Collections.Generic;
+    using System.Linq;
     using FA = SolidEdgeAssembly_VALRETIA;
     using FD = SolidEdgeDraft_VALRETIA;
     using FP = SolidEdgePart_VALRETIA;
@@ -17,20 +18,29 @@ namespace SEStandIn
 
     public partial class Sheet
     {
-        private readonly SheetSetup _setup = new SheetSetup();
-        public FD.SheetSetup SheetSetup { get { return _setup; } }
-        public bool BackgroundVisible { get; set; }
-        public FD.Sheet Background { get; set; }
+        private readonly SheetSetup _defaultSetup = new SheetSetup();
+        /// <summary>The sheet's `setup` line (Draft.005b.cs), or the A4 landscape default without a background.</summary>
+        internal SheetSetup Setup { get { return Of<SheetSetup>().FirstOrDefault() ?? _defaultSetup; } }
+        public FD.SheetSetup SheetSetup { get { return Setup; } }
+        public bool BackgroundVisible { get { return Setup.ShowBackground && Background != null; } set { Setup.ShowBackground = value; } }
+        /// <summary>The background sheet named on the setup line.</summary>
+        public FD.Sheet Background
+        {
+            get { return OwnerDocument == null ? null : OwnerDocument.Of<Sheet>().FirstOrDefault(s => s.Name == Setup.BackgroundName); }
+            set { Setup.BackgroundName = value == null ? "" : ((Sheet)value).Name; }
+        }
         public FS.LineStrings2d LineStrings2d { get { return new LineStrings2d(this); } }
         public FS.TextBoxes TextBoxes { get { return new TextBoxes(this); } }
         public FS.Balloons Balloons { get { return new Balloons(this); } }
         public FD.BlockOccurrences BlockOccurrences { get { return new BlockOccurrences(this); } }
     }
 
-    public class SheetSetup : FD.SheetSetup
+    public partial class SheetSetup : Element, FD.SheetSetup
     {
         public double SheetWidth { get; set; } = 0.297;
         public double SheetHeight { get; set; } = 0.21;
+        public string BackgroundName { get; set; } = "";
+        public bool ShowBackground { get; set; } = true;
     }
 
     public partial class Group
@@ -106,11 +116,10 @@ namespace SEStandIn
         public void Range(out double x1, out double y1, out double x2, out double y2)
         {
             x1 = y1 = double.MaxValue; x2 = y2 = double.MinValue;
-            foreach (var l in Of<Line2d>())
-            {
-                x1 = Math.Min(x1, Math.Min(l.X1, l.X2)); x2 = Math.Max(x2, Math.Max(l.X1, l.X2));
-                y1 = Math.Min(y1, Math.Min(l.Y1, l.Y2)); y2 = Math.Max(y2, Math.Max(l.Y1, l.Y2));
-            }
+            var xs = Of<Line2d>().SelectMany(l => new[] { l.X1, l.X2 }).Concat(Of<LineString2d>().SelectMany(l => l.Points.Where((v, i) => i % 2 == 0)));
+            var ys = Of<Line2d>().SelectMany(l => new[] { l.Y1, l.Y2 }).Concat(Of<LineString2d>().SelectMany(l => l.Points.Where((v, i) => i % 2 == 1)));
+            foreach (var x in xs) { x1 = Math.Min(x1, x); x2 = Math.Max(x2, x); }
+            foreach (var y in ys) { y1 = Math.Min(y1, y); y2 = Math.Max(y2, y); }
             if (x1 > x2) x1 = y1 = x2 = y2 = 0;
         }
     }
@@ -131,8 +140,10 @@ namespace SEStandIn
 
     public partial class Dimension
     {
-        /// <summary>1 when the dimension's value is exposed as a property named ExposeName.</summary>
-        public int Expose { get; set; }
+        private int _expose;
+        private string _exposedAs;
+        /// <summary>1 when the dimension's value is exposed as a custom property named ExposeName (Model.005b.cs).</summary>
+        public int Expose { get { return _expose; } set { _expose = value; Exposure.Apply(this, _expose, ExposeName, Value, ref _exposedAs); } }
         public string ExposeName { get; set; } = "";
     }
 
@@ -142,11 +153,9 @@ namespace SEStandIn
         public FP.ModelingModeConstants ModelingMode { get; set; } = FP.ModelingModeConstants.seModelingModeOrdered;
     }
 
-    /// <summary>A coordinate system of a part, kept by name (its geometry is not modelled).</summary>
+    /// <summary>A coordinate system of a part (origin and axes: Model.005b.cs).</summary>
     public partial class CoordinateSystem : Element, FP.CoordinateSystem
     {
-        public object Plane(FP.CoordinateSystemFeatureConstants Feature) { return null; }
-        public object Axis(object Axis) { return null; }
     }
 
     public class CoordinateSystems : ElementList<CoordinateSystem>, FP.CoordinateSystems
@@ -158,7 +167,10 @@ namespace SEStandIn
             FP.CoordinateSystemFeatureConstants Axis2, object Element2, FP.FeaturePropertyConstants Property2,
             object Origin, FW.KeyPointType OriginKeyPoint, double x, double y, double z)
         {
-            return Holder.Add(new CoordinateSystem { Name = Holder.NewName("Coordinate System ") });
+            var cs = CoordinateSystem.ByGeometry(Axis1, Element1, Property1, Axis2, Element2, Property2, Origin, OriginKeyPoint, x, y, z);
+            cs.Name = Holder.NewName("Coordinate System ");
+            Holder.OwnerDocument.Dirty = true;
+            return Holder.Add(cs);
         }
     }
 
@@ -185,6 +197,10 @@ namespace SEStandIn
         public string Kind { get; set; }
         public object Reference1 { get; set; }
         public object Reference2 { get; set; }
+        /// <summary>The constraining points (planar) or the measured references (angular), when given.</summary>
+        public object Extra1 { get; set; }
+        public object Extra2 { get; set; }
+        public bool NormalsAligned { get; set; }
         public double Angle { get; set; }
     }
 
@@ -192,17 +208,19 @@ namespace SEStandIn
     {
         public List<Relation3d> Items { get; } = new List<Relation3d>();
 
-        private Relation3d Add(string kind, object r1, object r2)
+        private Relation3d Add(string kind, object r1, object r2, bool aligned = false, object e1 = null, object e2 = null)
         {
-            var r = new Relation3d { Kind = kind, Reference1 = r1, Reference2 = r2 };
+            // constraining points are taken as values (the caller fills its arrays again for the next relation)
+            var r = new Relation3d { Kind = kind, Reference1 = r1, Reference2 = r2, NormalsAligned = aligned,
+                Extra1 = e1 is Array ? ((Array)e1).Clone() : e1, Extra2 = e2 is Array ? ((Array)e2).Clone() : e2 };
             Items.Add(r);
             return r;
         }
 
-        public object AddPlanar(object Reference1, object Reference2, bool NormalsAligned, object ConstrainingPoint1, object ConstrainingPoint2) { return Add("planar", Reference1, Reference2); }
-        public object AddAxial(object Reference1, object Reference2, bool NormalsAligned) { return Add("axial", Reference1, Reference2); }
+        public object AddPlanar(object Reference1, object Reference2, bool NormalsAligned, object ConstrainingPoint1, object ConstrainingPoint2) { return Add("planar", Reference1, Reference2, NormalsAligned, ConstrainingPoint1, ConstrainingPoint2); }
+        public object AddAxial(object Reference1, object Reference2, bool NormalsAligned) { return Add("axial", Reference1, Reference2, NormalsAligned); }
         public object AddAngular(object Reference1, object Reference2, bool Flag1, bool Flag2, object Reference3, object Reference4,
-            int Orientation, bool Flag3, bool Flag4, bool Flag5) { return Add("angular", Reference1, Reference2); }
+            int Orientation, bool Flag3, bool Flag4, bool Flag5) { return Add("angular", Reference1, Reference2, false, Reference3, Reference4); }
     }
 
     public partial class Occurrence

@@ -655,7 +655,7 @@ Namespace Geometry
                                 ' Groups qualify only at the right and bottom edges; the
                                 ' full-width case of the block search is not checked here.
                                 If (CornerResultVertical = SE_2dArea.VerticalNear.RightNear) And (CornerResultHorizontal = SE_2dArea.HorizontalNear.BottomNear) Then
-                                    AGroupRange.BlockOccIndex = i
+                                    AGroupRange.GroupIndex = i
                                     ListOfCorners.Add(AGroupRange)
                                 End If
 

@@ -3,7 +3,7 @@ Imports System.Reflection
 Namespace Model
     Public NotInheritable Class SECoordinateSystems
 
-        Public Function GetPartOccCoordSystemByName(ByVal Occ As SolidEdgeAssembly_VALRETIA.Occurrence, ByVal CoorSystemName As String) As SolidEdgePart_VALRETIA.CoordinateSystem
+        Public Shared Function GetPartOccCoordSystemByName(ByVal Occ As SolidEdgeAssembly_VALRETIA.Occurrence, ByVal CoorSystemName As String) As SolidEdgePart_VALRETIA.CoordinateSystem
             ' Subassemblies return Nothing, since only part documents are searched.
             If Occ.Subassembly Then Return Nothing
 
@@ -19,7 +19,7 @@ Namespace Model
         ''' Returns the coordinate system named CoorSystemName, or Nothing when none matches or
         ''' reading fails.
         ''' </summary>
-        Public Function GetPartCoordSystemByName(ByVal Doc As SolidEdgePart_VALRETIA.PartDocument, ByVal CoorSystemName As String) As SolidEdgePart_VALRETIA.CoordinateSystem
+        Public Shared Function GetPartCoordSystemByName(ByVal Doc As SolidEdgePart_VALRETIA.PartDocument, ByVal CoorSystemName As String) As SolidEdgePart_VALRETIA.CoordinateSystem
             Dim oCoordSystems As SolidEdgePart_VALRETIA.CoordinateSystems = Nothing
             Dim oCoordSystem As SolidEdgePart_VALRETIA.CoordinateSystem = Nothing
 
@@ -123,7 +123,7 @@ Namespace Model
         ''' Three planar relations are added in a fixed order: XY, YZ, then ZX. Together they bring
         ''' both coordinate systems to the same position and orientation.
         ''' </summary>
-        Public Sub JoinCoordSystems(ByVal oDoc As SolidEdgeAssembly_VALRETIA.AssemblyDocument, ByVal Occurrence1 As SolidEdgeAssembly_VALRETIA.Occurrence, ByVal Coord1 As SolidEdgePart_VALRETIA.CoordinateSystem, ByVal Occurrence2 As SolidEdgeAssembly_VALRETIA.Occurrence, ByVal Coord2 As SolidEdgePart_VALRETIA.CoordinateSystem)
+        Public Shared Sub JoinCoordSystems(ByVal oDoc As SolidEdgeAssembly_VALRETIA.AssemblyDocument, ByVal Occurrence1 As SolidEdgeAssembly_VALRETIA.Occurrence, ByVal Coord1 As SolidEdgePart_VALRETIA.CoordinateSystem, ByVal Occurrence2 As SolidEdgeAssembly_VALRETIA.Occurrence, ByVal Coord2 As SolidEdgePart_VALRETIA.CoordinateSystem)
             Dim PlaneReference1 As Object
             Dim PlaneReference2 As Object
             Dim Plane1 As SolidEdgeGeometry_VALRETIA.Face

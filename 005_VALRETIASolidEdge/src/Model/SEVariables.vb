@@ -130,7 +130,7 @@ Namespace Model
         '--- DELETE a variable
         '--- Sub Call                  : Call DeleteVariable(SEDocument, "myVar")
         '-----------------------------------------------------------------------------------------------------------
-        Public Sub DeleteVariable(ByVal SEDocument As Object, ByVal VariableName As String)
+        Public Shared Sub DeleteVariable(ByVal SEDocument As Object, ByVal VariableName As String)
             Dim oVariable As Variable = Nothing
             Dim SEVariables As Variables = Nothing
 
