@@ -1,4 +1,3 @@
-Imports SolidEdgeAssembly_VALRETIA
 
 ''' <summary>
 ''' Walks the occurrence tree of an assembly. FileInfos holds one OccElementInfo per document file
@@ -27,7 +26,7 @@ Friend Class SEAsmTree
     Friend ReadOnly Property FileInfos As New Dictionary(Of String, OccElementInfo)(StringComparer.OrdinalIgnoreCase)
     Friend ReadOnly Property UniqueAsmNodes As New List(Of OccInfo)
 
-    Friend Sub TraverseOccurrenceTree(ByVal TopAsm As AssemblyDocument)
+    Friend Sub TraverseOccurrenceTree(ByVal TopAsm As SolidEdgeAssembly_VALRETIA.AssemblyDocument)
         FileInfos.Clear()
         UniqueAsmNodes.Clear()
         Dim TopElement As New OccElementInfo(TopAsm)
@@ -37,8 +36,8 @@ Friend Class SEAsmTree
         AddChildren(TopNode, TopAsm.Occurrences, 1)
     End Sub
 
-    Private Sub AddChildren(ByVal Parent As OccInfo, ByVal Occs As Occurrences, ByVal Level As Integer)
-        For Each Occ As Occurrence In Occs
+    Private Sub AddChildren(ByVal Parent As OccInfo, ByVal Occs As SolidEdgeAssembly_VALRETIA.Occurrences, ByVal Level As Integer)
+        For Each Occ As SolidEdgeAssembly_VALRETIA.Occurrence In Occs
             If SkipBomExclusions AndAlso Not Occ.IncludeInBom Then Continue For
             Dim Element As OccElementInfo = Nothing
             Dim IsNew As Boolean = Not FileInfos.TryGetValue(Occ.OccurrenceFileName, Element)
@@ -53,7 +52,7 @@ Friend Class SEAsmTree
             If Not Parent.Children.ContainsKey(Element.OccFullFileName) Then Parent.Children.Add(Element.OccFullFileName, Node)
             ' A sub-assembly's own BOM is built once, at its first occurrence.
             If IsNew AndAlso Element.IsValid AndAlso Element.IsAssembly Then
-                Dim SubAsm As AssemblyDocument = TryCast(Occ.OccurrenceDocument, AssemblyDocument)
+                Dim SubAsm As SolidEdgeAssembly_VALRETIA.AssemblyDocument = TryCast(Occ.OccurrenceDocument, SolidEdgeAssembly_VALRETIA.AssemblyDocument)
                 If SubAsm IsNot Nothing Then
                     UniqueAsmNodes.Add(Node)
                     AddChildren(Node, SubAsm.Occurrences, Level + 1)

@@ -1,13 +1,6 @@
 ' Example of 009 (VALRETIA.Framework): NLS texts, ProgramOptions in each store (Ini, Xml,
 ' Config, Registry; private and global), geometry, Logging and the log4net indent converter,
 ' MathExt and StringExtensions. Prints what the library computes on the input in Data/.
-Imports System.ComponentModel
-Imports System.Globalization
-Imports VALRETIA.Framework.Config
-Imports VALRETIA.Framework.Geometry
-Imports VALRETIA.Framework.IO
-Imports VALRETIA.Framework.Math
-Imports VALRETIA.Framework.Text
 
 Public Class ExampleOptions
     <Category("General"), DisplayName("Name")>

@@ -4,15 +4,6 @@
 ' coordinate system and on the document, variables and dimensions (bracket.par), finding and
 ' creating coordinate systems and joining two parts at them (fixture.asm). The documents are
 ' changed in memory only; the changed part is saved to Output/bracket.par beside the program.
-Imports System.Globalization
-Imports VALRETIA.SolidEdge.Basic
-Imports VALRETIA.SolidEdge.Geometry
-Imports VALRETIA.SolidEdge.Model
-Imports FW = SolidEdgeFramework_VALRETIA
-Imports FD = SolidEdgeDraft_VALRETIA
-Imports FP = SolidEdgePart_VALRETIA
-Imports FA = SolidEdgeAssembly_VALRETIA
-Imports FG = SolidEdgeGeometry_VALRETIA
 
 Module Program
     Private DataDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data")

@@ -4,8 +4,6 @@
 ' dictionary (Data/pdm/Admin/PDMItemTypesInfo.xml beside the cache Data/pdm/cache) and IxfInfo on
 ' the metadata of a document in both forms (Data/metadata/100200_B.par.XML and .IXF). The stand-in
 ' PDM's server store is Data/pdm/server/<item>/<revision>/<files>.
-Imports SEStandIn
-Imports VALRETIA.SolidEdge.Teamcenter
 
 Module Program
     Private BaseDir As String = AppDomain.CurrentDomain.BaseDirectory

@@ -1,6 +1,3 @@
-Imports DrawingFinder
-Imports DrawingFinder.SolidEdge.Model
-
 ''' <summary>
 ''' Drawing Finder's model list on the SE stand-in: the assembly in Data\ holds a bracket twice,
 ''' a sheet-metal cover and a frame sub-assembly (a rail and the same bracket); drawings exist for

@@ -1,6 +1,3 @@
-Imports System.Globalization
-Imports System.Text.RegularExpressions
-
 ''' <summary>
 ''' Export ERP on the SE stand-in: the export of the example assembly (three parts, one used twice,
 ''' and a sub-assembly) through the tool and through TransferHandler, SEModelParser and

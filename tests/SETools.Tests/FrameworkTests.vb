@@ -1,7 +1,3 @@
-Imports System.ComponentModel
-Imports VALRETIA.Framework.Config
-Imports VALRETIA.Framework.Text
-
 Public Class NLSTests
     Private Shared ReadOnly LangPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Languages")
 

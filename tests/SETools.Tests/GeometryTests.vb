@@ -1,5 +1,3 @@
-Imports VALRETIA.Framework.Geometry
-
 Public Class GeometryTests
     <Fact>
     Public Sub Matrix3DInvertsThroughGaussAndRefusesASingularMatrix()

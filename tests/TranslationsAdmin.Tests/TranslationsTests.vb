@@ -1,6 +1,3 @@
-Imports TranslationsAdmin
-Imports VALRETIA.Office.Excel
-
 Public Class TranslationsTests
     Private Shared ReadOnly DataPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data")
 

@@ -1,7 +1,3 @@
-Imports VALRETIA.SolidEdge.Basic
-Imports VALRETIA.SolidEdge.Geometry
-Imports P = VALRETIA.SolidEdge.Basic.SEProperties.eFileProperties
-
 ''' <summary>
 ''' 005 on the SE stand-in: the rules the example rests on - standard properties written by their
 ''' German names are the ones read by ID, the name-based get tells "not found" from "failed", and

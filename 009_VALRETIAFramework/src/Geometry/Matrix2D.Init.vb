@@ -1,4 +1,3 @@
-Option Explicit On
 Namespace Geometry
     Partial Public Class Matrix2D
         ' Initialisers and equality that the constructors and the <> operator call. Points are row

@@ -1,4 +1,3 @@
-Option Explicit On
 Namespace Geometry
     Partial Public Class Matrix3D
         ' Initialisers, equality and the Gauss-Jordan solver that the constructors, Invert and the

@@ -1,4 +1,3 @@
-Option Explicit On
 Namespace Geometry
     Partial Public Class Point2D
         ''' <summary>The point as a homogeneous row vector times m (see Matrix2D).</summary>

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-Imports System.Globalization
 
 Namespace Interfaces
 
@@ -48,10 +46,10 @@ Namespace Interfaces
             Public Property TargetFormat As String = ""
 
             ''' <summary>Position of the field in its list (set when the lists are initialised).</summary>
-            <Browsable(False)>
+            <System.ComponentModel.Browsable(False)>
             Public Property FieldID As Integer
 
-            <Browsable(False)>
+            <System.ComponentModel.Browsable(False)>
             Public ReadOnly Property SourceNameString As String
                 Get
                     Return SourceName
@@ -59,7 +57,7 @@ Namespace Interfaces
             End Property
 
             ''' <summary>The table of a TRANSLATE field, built from TargetFormat.</summary>
-            <Browsable(False)>
+            <System.ComponentModel.Browsable(False)>
             Public Property Translator As Dictionary(Of String, String)
 
             Public Overrides Function ToString() As String
@@ -137,7 +135,7 @@ Namespace Interfaces
         Property UniqueAsmElementList As List(Of ITransferOptions.TransferElement)
         Property NodeCount As Integer
         Property BomLevelMax As Integer
-        Property FormatProvider As CultureInfo
+        Property FormatProvider As System.Globalization.CultureInfo
         Property ErrText As String
         Function ReadInputItems() As Boolean
         Function ReadInputNodeValuesForItem(ByVal Item As ITransferOptions.TransferElement) As List(Of ITransferOptions.TransferFieldData)

@@ -1,6 +1,3 @@
-Imports DocumentFormat.OpenXml
-Imports DocumentFormat.OpenXml.Packaging
-Imports DocumentFormat.OpenXml.Spreadsheet
 
 Namespace Global.VALRETIA.Office.Excel
 
@@ -12,16 +9,16 @@ Namespace Global.VALRETIA.Office.Excel
 
         Public Shared Function CreateExcelDocument(ByVal ds As DataSet, ByVal excelFilename As String) As Boolean
             Try
-                Using document As SpreadsheetDocument = SpreadsheetDocument.Create(excelFilename, SpreadsheetDocumentType.Workbook)
-                    Dim wbPart As WorkbookPart = document.AddWorkbookPart()
-                    wbPart.Workbook = New Workbook()
-                    Dim sheets As Sheets = wbPart.Workbook.AppendChild(New Sheets())
+                Using document As Packaging.SpreadsheetDocument = Packaging.SpreadsheetDocument.Create(excelFilename, OpenXml.SpreadsheetDocumentType.Workbook)
+                    Dim wbPart As Packaging.WorkbookPart = document.AddWorkbookPart()
+                    wbPart.Workbook = New Spreadsheet.Workbook()
+                    Dim sheets As Spreadsheet.Sheets = wbPart.Workbook.AppendChild(New Spreadsheet.Sheets())
                     Dim sheetId As UInteger = 1
 
                     For Each dt As DataTable In ds.Tables
-                        Dim wsPart As WorksheetPart = wbPart.AddNewPart(Of WorksheetPart)()
-                        Dim sheetData As New SheetData()
-                        wsPart.Worksheet = New Worksheet(sheetData)
+                        Dim wsPart As Packaging.WorksheetPart = wbPart.AddNewPart(Of Packaging.WorksheetPart)()
+                        Dim sheetData As New Spreadsheet.SheetData()
+                        wsPart.Worksheet = New Spreadsheet.Worksheet(sheetData)
 
                         sheetData.AppendChild(TextRow(1, From c As DataColumn In dt.Columns Select c.ColumnName))
                         Dim rowIndex As UInteger = 2
@@ -30,7 +27,7 @@ Namespace Global.VALRETIA.Office.Excel
                             rowIndex += 1UI
                         Next
 
-                        sheets.AppendChild(New Sheet() With {.Id = wbPart.GetIdOfPart(wsPart), .SheetId = sheetId, .Name = dt.TableName})
+                        sheets.AppendChild(New Spreadsheet.Sheet() With {.Id = wbPart.GetIdOfPart(wsPart), .SheetId = sheetId, .Name = dt.TableName})
                         sheetId += 1UI
                     Next
 
@@ -43,14 +40,14 @@ Namespace Global.VALRETIA.Office.Excel
             End Try
         End Function
 
-        Private Shared Function TextRow(ByVal rowIndex As UInteger, ByVal values As IEnumerable(Of String)) As Row
-            Dim row As New Row() With {.RowIndex = rowIndex}
+        Private Shared Function TextRow(ByVal rowIndex As UInteger, ByVal values As IEnumerable(Of String)) As Spreadsheet.Row
+            Dim row As New Spreadsheet.Row() With {.RowIndex = rowIndex}
             Dim col As Integer = 0
             For Each value As String In values
-                Dim txt As New Text(value) With {.Space = SpaceProcessingModeValues.Preserve}
-                row.AppendChild(New Cell() With {.CellReference = ColumnLetters(col) & rowIndex.ToString(),
-                                                 .DataType = CellValues.InlineString,
-                                                 .InlineString = New InlineString(txt)})
+                Dim txt As New Spreadsheet.Text(value) With {.Space = OpenXml.SpaceProcessingModeValues.Preserve}
+                row.AppendChild(New Spreadsheet.Cell() With {.CellReference = ColumnLetters(col) & rowIndex.ToString(),
+                                                 .DataType = Spreadsheet.CellValues.InlineString,
+                                                 .InlineString = New Spreadsheet.InlineString(txt)})
                 col += 1
             Next
             Return row

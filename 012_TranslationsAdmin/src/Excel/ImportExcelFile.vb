@@ -1,5 +1,3 @@
-Imports DocumentFormat.OpenXml.Packaging
-Imports DocumentFormat.OpenXml.Spreadsheet
 
 Namespace Global.VALRETIA.Office.Excel
 
@@ -13,17 +11,17 @@ Namespace Global.VALRETIA.Office.Excel
         Public Shared Function ImportExcelDocument(ByVal excelFilename As String, ByVal HeaderRow As Integer, ByVal DataRow As Integer) As DataSet
             Dim ds As New DataSet
 
-            Using document As SpreadsheetDocument = SpreadsheetDocument.Open(excelFilename, False)
-                Dim wbPart As WorkbookPart = document.WorkbookPart
-                Dim sharedStrings As SharedStringTable = Nothing
+            Using document As Packaging.SpreadsheetDocument = Packaging.SpreadsheetDocument.Open(excelFilename, False)
+                Dim wbPart As Packaging.WorkbookPart = document.WorkbookPart
+                Dim sharedStrings As Spreadsheet.SharedStringTable = Nothing
                 If wbPart.SharedStringTablePart IsNot Nothing Then sharedStrings = wbPart.SharedStringTablePart.SharedStringTable
 
-                For Each sh As Sheet In wbPart.Workbook.Sheets.Elements(Of Sheet)()
-                    Dim wsPart As WorksheetPart = CType(wbPart.GetPartById(sh.Id.Value), WorksheetPart)
+                For Each sh As Spreadsheet.Sheet In wbPart.Workbook.Sheets.Elements(Of Spreadsheet.Sheet)()
+                    Dim wsPart As Packaging.WorksheetPart = CType(wbPart.GetPartById(sh.Id.Value), Packaging.WorksheetPart)
                     Dim dt As New DataTable(sh.Name.Value)
                     Dim rowNumber As Integer = 0
 
-                    For Each r As Row In wsPart.Worksheet.Descendants(Of Row)()
+                    For Each r As Spreadsheet.Row In wsPart.Worksheet.Descendants(Of Spreadsheet.Row)()
                         rowNumber = If(r.RowIndex Is Nothing, rowNumber + 1, CInt(r.RowIndex.Value))
                         If rowNumber = HeaderRow Then
                             For Each c As KeyValuePair(Of Integer, String) In RowCells(r, sharedStrings)
@@ -55,17 +53,17 @@ Namespace Global.VALRETIA.Office.Excel
         ''' <summary>
         ''' The cells of a row as (zero-based column, text); cells without a value are left out.
         ''' </summary>
-        Private Shared Function RowCells(ByVal r As Row, ByVal sharedStrings As SharedStringTable) As List(Of KeyValuePair(Of Integer, String))
+        Private Shared Function RowCells(ByVal r As Spreadsheet.Row, ByVal sharedStrings As Spreadsheet.SharedStringTable) As List(Of KeyValuePair(Of Integer, String))
             Dim cells As New List(Of KeyValuePair(Of Integer, String))
             Dim col As Integer = -1
-            For Each c As Cell In r.Elements(Of Cell)()
+            For Each c As Spreadsheet.Cell In r.Elements(Of Spreadsheet.Cell)()
                 col = If(c.CellReference Is Nothing, col + 1, ColumnIndex(c.CellReference.Value))
                 Dim value As String = Nothing
-                If c.DataType IsNot Nothing AndAlso c.DataType.Value = CellValues.InlineString Then
+                If c.DataType IsNot Nothing AndAlso c.DataType.Value = Spreadsheet.CellValues.InlineString Then
                     If c.InlineString IsNot Nothing Then value = c.InlineString.InnerText
                 ElseIf c.CellValue IsNot Nothing Then
                     value = c.CellValue.Text
-                    If c.DataType IsNot Nothing AndAlso c.DataType.Value = CellValues.SharedString Then
+                    If c.DataType IsNot Nothing AndAlso c.DataType.Value = Spreadsheet.CellValues.SharedString Then
                         value = sharedStrings.ElementAt(Integer.Parse(value)).InnerText
                     End If
                 End If
