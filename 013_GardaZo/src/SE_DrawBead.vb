@@ -1274,7 +1274,7 @@ Module SE_DrawBead
 
                 For BeadArc = 0 To m_BeadCount - 1
                     ' Arc i is the first arc shifted by i steps along the line.
-                    oArc(0) = AddBeadArc(oArcs, pArcCenter.x + (BeadArc * dx), _
+                    oArc(0) = oArcs.AddByCenterStartEnd(pArcCenter.x + (BeadArc * dx), _
                                                         pArcCenter.y + (BeadArc * dy), _
                               pDestPoint.x + (BeadArc * dx), _
                                                     pDestPoint.y + (BeadArc * dy), _
@@ -1425,7 +1425,7 @@ Module SE_DrawBead
                     pInnerArcCenter.copy(pArcCenter.RotatePoint(ratio))
 
 
-                    oArc(0) = AddBeadArc(oArcs, m_pCenter.x + pInnerArcCenter.x, _
+                    oArc(0) = oArcs.AddByCenterStartEnd(m_pCenter.x + pInnerArcCenter.x, _
                                         m_pCenter.y + pInnerArcCenter.y, _
                                         m_pCenter.x + pOuterArcStart.x, _
                                         m_pCenter.y + pOuterArcStart.y, _
@@ -1489,7 +1489,7 @@ Module SE_DrawBead
                 pOuterArcEnd.copy(pArcEnd.RotatePoint(dsweepAngle))
                 pInnerArcCenter.copy(pArcCenter.RotatePoint(dsweepAngle))
 
-                oArc(0) = AddBeadArc(oArcs, m_pCenter.x + pInnerArcCenter.x, _
+                oArc(0) = oArcs.AddByCenterStartEnd(m_pCenter.x + pInnerArcCenter.x, _
                                 m_pCenter.y + pInnerArcCenter.y, _
                                 m_pCenter.x + pOuterArcStart.x, _
                                 m_pCenter.y + pOuterArcStart.y, _
@@ -1578,19 +1578,6 @@ Module SE_DrawBead
                 End If
             End If
         End If
-    End Function
-
-    ''' <summary>
-    ''' Adds one bead arc; the points are in the coordinates of the cached geometry, so for an
-    ''' element inside a drawing view they go through ViewToSheet first.
-    ''' </summary>
-    Private Function AddBeadArc(ByVal oArcs As Arcs2d, ByVal xc As Double, ByVal yc As Double, ByVal xs As Double, ByVal ys As Double, ByVal xe As Double, ByVal ye As Double) As Arc2d
-        If m_bObjectInView Then
-            m_oSelectedView.ViewToSheet(xc, yc, xc, yc)
-            m_oSelectedView.ViewToSheet(xs, ys, xs, ys)
-            m_oSelectedView.ViewToSheet(xe, ye, xe, ye)
-        End If
-        Return oArcs.AddByCenterStartEnd(xc, yc, xs, ys, xe, ye)
     End Function
 
     Private Sub dSwap(ByRef a As Double, ByRef b As Double)

@@ -99,7 +99,7 @@ namespace SEStandIn
             foreach (var e in c.Elements)
             {
                 string kind = KindOf(e.GetType());
-                if (kind == null) continue;
+                if (kind == null || !e.Saved) continue;
                 var f = new Fields(kind);
                 f.Set("name", e.Name);
                 e.Write(f);

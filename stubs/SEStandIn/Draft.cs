@@ -1,6 +1,8 @@
 // Part of the SE stand-in (stubs/SEStandIn): Solid Edge is a host program and is not rebuilt.
 // Draft documents: sheets holding 2D lines, arcs, circles, dimensions and drawing views (whose own
-// elements lie in view coordinates: sheet point = view origin + scale * view point).
+// elements lie in view coordinates: sheet point = view origin + scale * view point). What a tool
+// draws into a view goes onto the view's own sheet (DrawingView.Sheet, "viewsheet" lines), in view
+// coordinates.
 namespace SEStandIn
 {
     using System;
@@ -68,7 +70,11 @@ namespace SEStandIn
         public double OriginY { get; set; }
         public double ScaleFactor { get; set; } = 1.0;
         public FW.ObjectType Type { get { return FW.ObjectType.igDrawingViewObject; } }
-        public FD.Sheet Sheet { get { return (Sheet)Owner; } }
+        /// <summary>The view's own sheet (a draft section unless the file says otherwise).</summary>
+        public FD.Sheet Sheet
+        {
+            get { return Of<ViewSheet>().FirstOrDefault() ?? Add(new ViewSheet { SectionType = FD.SheetSectionTypeConstants.igDraftSection }); }
+        }
         public int UpdateCount { get; private set; }
         public void Update() { UpdateCount++; }
 
@@ -81,6 +87,13 @@ namespace SEStandIn
 
         internal override void Read(Fields f) { OriginX = f.Num("x"); OriginY = f.Num("y"); ScaleFactor = f.Num("scale", 1.0); }
         internal override void Write(Fields f) { f.Set("x", OriginX).Set("y", OriginY).Set("scale", ScaleFactor); }
+    }
+
+    /// <summary>The 2D sheet of a drawing view: its elements lie in view coordinates.</summary>
+    [Kind("viewsheet", Level = 3)]
+    public partial class ViewSheet : Sheet
+    {
+        internal override bool Saved { get { return Elements.Count > 0; } }
     }
 
     public class DrawingViews : ElementList<DrawingView>, FD.DrawingViews

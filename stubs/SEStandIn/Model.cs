@@ -35,6 +35,9 @@ namespace SEStandIn
         /// <summary>Locate filter numbers (as the tools pass them) that let this element be found.</summary>
         internal virtual int[] LocateFilters { get { return new int[0]; } }
 
+        /// <summary>False for an element that the document file leaves out (e.g. an empty view sheet).</summary>
+        internal virtual bool Saved { get { return true; } }
+
         /// <summary>What a pick on this element hands over to the tool.</summary>
         internal virtual object Located { get { return this; } }
 

@@ -5,12 +5,12 @@
 Public Class RndTanTests
     Private Const Draft As String = "draft" & vbLf &
         "style name=Sichtbar width=0.0005 active=1" & vbLf &
-        "sheet name=Sheet1 section=igDraftSection" & vbLf &
+        "sheet name=Sheet1" & vbLf &
         "line name=Edge1 x1=0.05 y1=0.1 x2=0.1 y2=0.1" & vbLf &
         "line name=Edge2 x1=0.15 y1=0.15 x2=0.15 y2=0.2" & vbLf &
         "line name=Cross1 x1=0.07 y1=0.02 x2=0.07 y2=0.06" & vbLf &
         "line name=Parallel1 x1=0.05 y1=0.25 x2=0.1 y2=0.25" & vbLf &
-        "view name=View1" & vbLf &
+        "view name=View1 x=0.1 y=0.05 scale=0.5" & vbLf &
         "dvline name=ViewEdge1 x1=0.25 y1=0.1 x2=0.3 y2=0.1" & vbLf &
         "dvline name=ViewEdge2 x1=0.35 y1=0.15 x2=0.35 y2=0.2" & vbLf &
         "end" & vbLf
@@ -49,13 +49,18 @@ Public Class RndTanTests
         Next
     End Sub
 
-    Private Shared Function NewLines(doc As SEStandIn.DraftDocument) As String()
-        Return CType(doc.ActiveSheet, SEStandIn.Sheet).Lines2d.Cast(Of SEStandIn.Line2d)().Skip(4).
+    ''' <summary>The sheet the tool draws on: the active sheet, or the drawing view's own sheet.</summary>
+    Private Shared Function Target(doc As SEStandIn.DraftDocument, inView As Boolean) As SEStandIn.Sheet
+        Return CType(If(inView, doc.ActiveSheet.DrawingViews.Item(1).Sheet, doc.ActiveSheet), SEStandIn.Sheet)
+    End Function
+
+    Private Shared Function NewLines(doc As SEStandIn.DraftDocument, Optional inView As Boolean = False) As String()
+        Return Target(doc, inView).Lines2d.Cast(Of SEStandIn.Line2d)().Skip(If(inView, 0, 4)).
             Select(Function(l) String.Format(Globalization.CultureInfo.InvariantCulture, "({0},{1})-({2},{3})", l.X1, l.Y1, l.X2, l.Y2)).ToArray()
     End Function
 
-    Private Shared Function Relations(doc As SEStandIn.DraftDocument) As String()
-        Return CType(CType(doc.ActiveSheet, SEStandIn.Sheet).Relations2d, SEStandIn.Relations2d).Cast(Of SEStandIn.Relation2d)().
+    Private Shared Function Relations(doc As SEStandIn.DraftDocument, Optional inView As Boolean = False) As String()
+        Return CType(Target(doc, inView).Relations2d, SEStandIn.Relations2d).Cast(Of SEStandIn.Relation2d)().
             Select(Function(r) r.RelationType & " " & r.Object1 & ":" & r.Key1 & " " & r.Object2 & ":" & r.Key2).ToArray()
     End Function
 
@@ -70,9 +75,11 @@ Public Class RndTanTests
 
     <Fact>
     Public Sub TwoLinesOfADrawingViewAreJoinedInTheView()
-        Dim doc = RunJob(0.275, 0.1, 0.35, 0.175)
-        Assert.Equal({"(0.3,0.1)-(0.35,0.1)", "(0.35,0.15)-(0.35,0.1)"}, NewLines(doc))
-        Assert.Contains("colinear ViewEdge1:0 Line1:0", Relations(doc))
+        ' The view maps its point (x, y) to (0.1 + x / 2, 0.05 + y / 2) on the sheet; the new lines go
+        ' onto the view's own sheet, in view coordinates.
+        Dim doc = RunJob(0.2375, 0.1, 0.275, 0.1375)
+        Assert.Equal({"(0.3,0.1)-(0.35,0.1)", "(0.35,0.15)-(0.35,0.1)"}, NewLines(doc, True))
+        Assert.Contains("colinear ViewEdge1:0 Line1:0", Relations(doc, True))
         Assert.Equal(1, CType(doc.ActiveSheet.DrawingViews.Item(1), SEStandIn.DrawingView).UpdateCount)
     End Sub
 

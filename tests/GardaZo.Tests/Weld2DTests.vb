@@ -55,8 +55,9 @@ Public Class Weld2DTests
         Return doc
     End Function
 
-    Private Shared Function Beads(doc As SEStandIn.DraftDocument) As SEStandIn.Arc2d()
-        Dim groups As SolidEdgeFrameworkSupport_VALRETIA.Groups = doc.ActiveSheet.Groups
+    Private Shared Function Beads(doc As SEStandIn.DraftDocument, Optional inView As Boolean = False) As SEStandIn.Arc2d()
+        Dim sheet As SolidEdgeDraft_VALRETIA.Sheet = If(inView, doc.ActiveSheet.DrawingViews.Item(1).Sheet, doc.ActiveSheet)
+        Dim groups As SolidEdgeFrameworkSupport_VALRETIA.Groups = sheet.Groups
         Assert.Equal(1, groups.Count)
         Dim g As SEStandIn.Group = CType(groups.Item(1), SEStandIn.Group)
         Assert.Equal("Schweißung 5 mm", g.UserDefinedName)
@@ -130,13 +131,14 @@ Public Class Weld2DTests
     End Sub
 
     <Fact>
-    Public Sub ElementInAView_BeadsLieOnTheSheetImageOfTheElement()
-        ' A pick inside a drawing view hands over a reference to the view's element (view
-        ' coordinates); the view maps (0,0)-(0.1,0) to (0.5,0.3)-(0.55,0.3) on the sheet at scale 0.5.
-        For Each a In Beads(RunJob({"click:0.52,0.3", "move:0.52,0.305", "click:0.52,0.305"}))
+    Public Sub ElementInAView_BeadsLieOnTheElementOnTheViewsSheet()
+        ' A pick inside a drawing view hands over a reference to the view's element; the view maps
+        ' (0,0)-(0.1,0) to (0.5,0.3)-(0.55,0.3) on the sheet at scale 0.5. The beads go onto the
+        ' view's own sheet, in view coordinates.
+        For Each a In Beads(RunJob({"click:0.52,0.3", "move:0.52,0.305", "click:0.52,0.305"}), True)
             Dim c = Chord(a)
-            Assert.InRange(c(0), 0.5, 0.55) : Assert.Equal(0.3, c(1), 6)
-            Assert.Equal(0.3 + 0.5 * S, c(3), 6)
+            Assert.InRange(c(0), 0.0, 0.1) : Assert.Equal(0.0, c(1), 6)
+            Assert.Equal(S, c(3), 6)
         Next
     End Sub
 
