@@ -1,10 +1,14 @@
 #!/usr/bin/env bash
 # Builds the whole suite (SETools.sln) and runs every test assembly under Mono with xunit's
 # console runner. Prints a closing line "N passed, N failed"; exits non-zero on a failure.
+# The tests keep off the user's settings: the config home (ApplicationData under Mono) is a
+# temporary folder for the run.
 set -u
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build SETools.sln -nologo -v q -clp:ErrorsOnly || { echo "0 passed, 1 failed"; exit 1; }
+export XDG_CONFIG_HOME=$(mktemp -d)
+trap 'rm -rf "$XDG_CONFIG_HOME"' EXIT
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 total=0; failed=0; status=0
 for dll in tests/*/bin/Debug/*.Tests.dll; do

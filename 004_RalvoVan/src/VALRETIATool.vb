@@ -164,6 +164,7 @@ Public Class VALRETIATool
             ' A failed cast is ignored and leaves _SEApplication at its previous value. On the
             ' first call that value is Nothing.
             _SEApplication = CType(SEAppl, SolidEdgeFramework_VALRETIA.Application)
+            _SolidEdgeMPack = GetSEMPVersion(_SEApplication)
         Catch ex As Exception
             ' do nothing
         End Try

@@ -285,7 +285,7 @@ Friend Class frmMainGroups
             Case DimFunctions.MultiplyXnFullCircle : Integer.TryParse(m_Options.DimCount360Number, count)
             Case Else : count = -1
         End Select
-        If count = 0 OrElse count < -1 Then
+        If count < 1 AndAlso {DimFunctions.MultiplyXn, DimFunctions.PostXn, DimFunctions.MultiplyXnFullCircle}.Contains(func) Then
             ShowStatus(Nls("MessageText.WrongCount"))
             Return False
         ElseIf count > 0 Then

@@ -34,6 +34,20 @@ Public Class OutputOptions
 
   End Sub
 
+  ''' <summary>
+  ''' getter/setter for version number of options (a file without it reads as 0)
+  ''' </summary>
+  <System.ComponentModel.Category("Class")> _
+  <System.ComponentModel.Description("Version of these preferences, do NOT change")> _
+  <System.ComponentModel.DisplayName("FilePrefsVersion")> _
+  Public Property FilePrefsVersion As Integer = 0
+
+  ''' <summary>
+  ''' getter for version number of options
+  ''' </summary>
+  <System.ComponentModel.Browsable(False)> _
+  Public ReadOnly Property ToolPrefsVersion As Integer = 0
+
   Public Property TargetPath As String Implements ITransferOutputOptions.TargetPath
   Public Property DeleteExistingFiles As Boolean Implements ITransferOutputOptions.DeleteExistingFiles
   Public Property OutputGeneralMode As VALRETIA.Framework.Interfaces.ITransferOutputOptions.eOutputMode Implements ITransferOutputOptions.OutputGeneralMode

@@ -86,6 +86,20 @@ Public Class TransferOptions
         Me.StructureFields = New List(Of TransferField)
     End Sub
 
+    ''' <summary>
+    ''' getter/setter for version number of options (a file without it reads as 0)
+    ''' </summary>
+    <System.ComponentModel.Category("Class")>
+    <System.ComponentModel.Description("Version of these preferences, do NOT change")>
+    <System.ComponentModel.DisplayName("FilePrefsVersion")>
+    Public Property FilePrefsVersion As Integer = 0
+
+    ''' <summary>
+    ''' getter for version number of options
+    ''' </summary>
+    <System.ComponentModel.Browsable(False)>
+    Public ReadOnly Property ToolPrefsVersion As Integer = 0
+
 
     ''' <summary>
     ''' Validates values and fulfills initial values

@@ -199,19 +199,14 @@ Public Class FormTransAdmin
     ''' <summary>
     ''' Fills the combo with name/index pairs for every language in the file.
     ''' </summary>
-    Private Sub SetLanguagesCombo(ByVal TheTrans As LangTranslations, ByVal PrimLang As Integer, ByRef cbo As ComboBox)
-
-        Dim i As Integer
-        Dim lCount As Integer = 0
-
-        lCount = TheTrans.LanguageCount
+    Private Sub SetLanguagesCombo(ByVal TheTrans As LangTranslationsEdit, ByVal PrimLang As Integer, ByRef cbo As ComboBox)
 
         cbo.Items.Clear()
-        ' Language indexes start at 1, and Index carries that value. Items.Clear resets the
-        ' selection, so setting SelectedIndex to 0 raises CboLang_SelectedIndexChanged, which sets
-        ' SecLang and reloads the translation list.
-        For i = 1 To lCount Step 1
-            cbo.Items.Add(New With {.Name = TheTrans.Language(i), .Index = i})
+        ' Index carries the language's own ID, which need not follow on from the others once a
+        ' language is deleted. Items.Clear resets the selection, so setting SelectedIndex to 0
+        ' raises CboLang_SelectedIndexChanged, which sets SecLang and reloads the translation list.
+        For Each LangName As String In TheTrans.GetLanguages()
+            cbo.Items.Add(New With {.Name = LangName, .Index = TheTrans.LanguageIndex(LangName)})
         Next
         cbo.DisplayMember = "Name"
         cbo.ValueMember = "Index"
@@ -542,10 +537,10 @@ Public Class FormTransAdmin
     Private Sub MenuDeleteLang_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuDeleteLang.Click
 
         Dim LangName As String = CboLang.SelectedItem.Name
-        ' This is the number of translations found, not an index. When it is 0, nothing is asked
-        ' and nothing is deleted.
+        ' This is the number of translations found, not an index. The question is asked when it
+        ' is 0 too, so a language added by mistake can be deleted.
         Dim langIndex As Integer = Translations.TranslationCountByLanguage(LangName)
-        If langIndex > 0 Then
+        If langIndex >= 0 Then
             If MsgBox(String.Format("Sollen die Übersetzungen für ""{0}"" in allen Kategorien gelöscht werden ({1} Übersetzungen gefunden)?", _
                             Translations.LanguageNameByIndex(LangName), langIndex), _
                 MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2) _
@@ -594,7 +589,7 @@ Public Class FormTransAdmin
     Private Sub MenuDeleteCat_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuDeleteCat.Click
         Dim Category As String = DirectCast(CboCategory.SelectedItem, LangTranslationsEdit.CategoryTranslated).CatName
         Dim CatIndex As Integer = Translations.TranslationCountByCategory(Category)
-        If CatIndex > 0 Then
+        If CatIndex >= 0 Then
             If MsgBox(String.Format("Sollen die Übersetzungen für ""{0}"" in allen Sprachen gelöscht werden ({1} Übersetzungen gefunden)?", Category, CatIndex), _
                 MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2) _
                     = MsgBoxResult.Yes Then

@@ -35,6 +35,9 @@ namespace AMS.Profile
         /// <summary>Stores a value; null removes the entry.</summary>
         public abstract void SetValue(string section, string entry, object value);
 
+        /// <summary>Removes the entry, in each format through SetValue with null; a missing one is left so.</summary>
+        public virtual void RemoveEntry(string section, string entry) { SetValue(section, entry, null); }
+
         public virtual bool HasEntry(string section, string entry)
         {
             return GetValue(section, entry) != null;

@@ -7,11 +7,13 @@
 // usage: HostRunner <tool dll | Tools folder> <document> [--cmd N] [--lang culture] [actions...] [--save out]
 // actions (coordinates in sheet metres, as the document file holds them):
 //   click:x,y  rclick:x,y  down:x,y  move:x,y      mouse picks (left, or right for rclick)
-//   button:Name        click a button, menu item or tool strip item of an open form
+//   button:Name        click a button, menu item, tool strip or context menu item of an open form
+//   rbutton:Name       right-click a control of an open form (mouse down and up, right button)
 //   check:Name[=0|1]   check (or uncheck) a check box / radio button / checked item
 //   text:Name=value    type text into a text box or combo box
 //   select:Name=item   choose an item of a combo box or list box by its text
-//   msgbox:Answer      the answer to the next message box (OK, Cancel, Yes, No; default OK/Yes)
+//   msgbox:Answer      the answer to the next message box (OK, Cancel, Yes, No; default OK/Yes);
+//                      answers before the first other action are queued before the command starts
 //   key:code           a key press sent to the command
 //   idle               an idle cycle of the command
 //   done               end the command
@@ -83,7 +85,8 @@ namespace HostRunner
             string dll = Directory.Exists(toolPath) ? FindToolDll(toolPath) : Path.GetFullPath(toolPath);
             string toolDir = Path.GetDirectoryName(dll);
             string root = Path.GetFileName(toolDir).Equals("Tools", StringComparison.OrdinalIgnoreCase) ? Path.GetDirectoryName(toolDir) : toolDir;
-            string globalPath = Path.Combine(root, "Preferences");
+            string globalPath = GlobalPreferencesPath(root, toolDir) ?? Path.Combine(root, "Preferences");
+            Console.WriteLine("GLOBAL PREFERENCES: " + globalPath);
 
             // As a host does for its plug-ins: a reference that names another version of an assembly
             // in the tool's folder (e.g. the resource reader that the tool's forms name) binds to it.
@@ -120,6 +123,7 @@ namespace HostRunner
             Console.WriteLine("ENVIRONMENT " + doc.EnvironmentCatid + ": " + (envCommands == null ? "no commands" : string.Join(",", envCommands)));
             short index = (short)(cmd ?? (envCommands != null && envCommands.Count > 0 ? envCommands[0] : 0));
             object docObj = doc;
+            while (actions.Count > 0 && actions[0].StartsWith("msgbox:")) { Console.WriteLine("ACTION " + actions[0]); Do(actions[0]); actions.RemoveAt(0); }
             Console.WriteLine("START COMMAND " + index);
             t1.StartCommand(index, ref docObj);
             Pump();
@@ -157,6 +161,21 @@ namespace HostRunner
             throw new FileNotFoundException("No tool DLL in " + folder);
         }
 
+        /// <summary>
+        /// The global preferences folder, as the add-in takes it: from the License manager's tool list
+        /// (SEAddinTools, made for the add-in), the folder set there, else its default Preferences;
+        /// null without the License manager beside the runner.
+        /// </summary>
+        private static string GlobalPreferencesPath(string root, string toolDir)
+        {
+            string exe = Path.Combine(root, "Licensing.exe");
+            if (!File.Exists(exe)) return null;
+            Type t = Assembly.LoadFrom(exe).GetType("Licensing.SEAddinTools", true);
+            object tools = Activator.CreateInstance(t, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic, null, new object[] { true }, null);
+            t.GetProperty("ToolPath").SetValue(tools, toolDir, null);
+            return (string)t.GetProperty("GlobalPreferencesPath").GetValue(tools, null);
+        }
+
         /// <summary>The add-in object that a generation-2 tool is initialised with (SEStandIn.AddIn).</summary>
         private static object CreateAddIn()
         {
@@ -191,6 +210,7 @@ namespace HostRunner
                         return;
                     }
                 case "button": Control(arg, c => Click(c)); return;
+                case "rbutton": Control(arg, c => RightClick((Control)c)); return;
                 case "check":
                     {
                         string[] p = arg.Split('=');
@@ -257,6 +277,13 @@ namespace HostRunner
             else throw new InvalidOperationException(c + " cannot be clicked");
         }
 
+        private static void RightClick(Control c)
+        {
+            var args = new MouseEventArgs(MouseButtons.Right, 1, c.Width / 2, c.Height / 2, 0);
+            foreach (string m in new[] { "OnMouseDown", "OnMouseUp" })
+                typeof(Control).GetMethod(m, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(c, new object[] { args });
+        }
+
         /// <summary>Finds a control or tool strip item by name on the open forms and acts on it.</summary>
         private static void Control(string name, Action<object> act)
         {
@@ -278,6 +305,11 @@ namespace HostRunner
                     var hit = FindItem(item, name);
                     if (hit != null) return hit;
                 }
+            if (parent.ContextMenuStrip != null)
+            {
+                var hit = Find(parent.ContextMenuStrip, name);
+                if (hit != null) return hit;
+            }
             foreach (Control c in parent.Controls)
             {
                 var hit = Find(c, name);

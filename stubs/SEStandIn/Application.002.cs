@@ -9,7 +9,9 @@
 // - the application's events (ApplicationEvents: BeforeCommandRun / AfterCommandRun, raised
 //   around each command's run, see Command.cs);
 // - the PDM object (SolidEdgeTCE): no Teamcenter is connected, so it answers "not managed";
-// - the option "use built-in data management" (off unless set).
+// - the option "use built-in data management" (off unless set);
+// - file names found whatever their case (OnDisk), as on Windows, whose file system ignores it:
+//   the tools lower-case the paths they hand over.
 namespace SEStandIn
 {
     using System;
@@ -41,7 +43,7 @@ namespace SEStandIn
         /// <summary>The document of a model file: the open one, else read once from disk (null when the file is missing).</summary>
         internal Document LoadModel(string path)
         {
-            if (string.IsNullOrEmpty(path) || !File.Exists(path)) return null;
+            if (string.IsNullOrEmpty(path) || !File.Exists(path = OnDisk(path))) return null;
             string full = Path.GetFullPath(path);
             var open = Docs.FirstOrDefault(d => string.Equals(d.FullName, full, StringComparison.OrdinalIgnoreCase));
             if (open != null) return open;
@@ -60,10 +62,10 @@ namespace SEStandIn
         /// </summary>
         public object FindWhereUsedDocuments(string ModelFile, object SearchPaths, bool IncludeSubFolders, object FileTypes)
         {
-            string model = Path.GetFullPath(ModelFile);
+            string model = Path.GetFullPath(OnDisk(ModelFile));
             var patterns = Strings(FileTypes).Select(p => new Regex("^" + Regex.Escape(p).Replace(@"\*", ".*").Replace(@"\?", ".") + "$", RegexOptions.IgnoreCase)).ToList();
             var found = new SortedSet<string>(StringComparer.OrdinalIgnoreCase);
-            foreach (string folder in Strings(SearchPaths))
+            foreach (string folder in Strings(SearchPaths).Select(OnDisk))
             {
                 if (!Directory.Exists(folder)) continue;
                 var files = Directory.EnumerateFiles(folder, "*", IncludeSubFolders ? SearchOption.AllDirectories : SearchOption.TopDirectoryOnly);
@@ -84,6 +86,17 @@ namespace SEStandIn
                 }
             }
             return found.ToArray();
+        }
+
+        /// <summary>The path of the file or folder on disk whose name matches the path's, case aside (the path when none does).</summary>
+        internal static string OnDisk(string path)
+        {
+            string full = Path.GetFullPath(path), parent = Path.GetDirectoryName(full);
+            if (File.Exists(full) || Directory.Exists(full) || parent == null) return path;
+            parent = OnDisk(parent);
+            string name = Path.GetFileName(full);
+            return !Directory.Exists(parent) ? path : Directory.EnumerateFileSystemEntries(parent)
+                .FirstOrDefault(e => string.Equals(Path.GetFileName(e), name, StringComparison.OrdinalIgnoreCase)) ?? path;
         }
 
         /// <summary>The non-empty strings of an array argument (or of a single string).</summary>

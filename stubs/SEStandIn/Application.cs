@@ -88,6 +88,7 @@ namespace SEStandIn
         /// <summary>Opens a document file and makes it the active document.</summary>
         public Document Open(string path)
         {
+            path = OnDisk(path);
             var doc = Docs.FirstOrDefault(d => string.Equals(d.FullName, System.IO.Path.GetFullPath(path), StringComparison.OrdinalIgnoreCase));
             if (doc == null)
             {

@@ -6,8 +6,8 @@
 Public Class DrawingFinderTests
 
     ''' <summary>A copy of the data folder, so file times can be set.</summary>
-    Private Shared Function CopyData() As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "dftmgr_" & Guid.NewGuid().ToString("N"))
+    Private Shared Function CopyData(Optional prefix As String = "dftmgr_") As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), prefix & Guid.NewGuid().ToString("N"))
         Dim src As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data")
         For Each f In Directory.GetFiles(src, "*", SearchOption.AllDirectories)
             Dim target As String = Path.Combine(dir, f.Substring(src.Length + 1))
@@ -33,9 +33,10 @@ Public Class DrawingFinderTests
                                                      Function(m) String.Join(",", m.DependentFiles.Select(Function(d) d.FileName)))
     End Function
 
+    ''' <summary>The tool lower-cases paths, as on Windows; the data lies under a folder name with capitals.</summary>
     <Fact>
     Public Sub EachUniqueModelWithItsDrawings()
-        Dim found = Drawings(ReadElements(CopyData(), 0))
+        Dim found = Drawings(ReadElements(CopyData("DftMgr_Data_"), 0))
         Assert.Equal(New String() {"bracket.par", "cover.psm", "frame.asm", "machine.asm", "rail.par"}, found.Keys.OrderBy(Function(k) k).ToArray())
         Assert.Equal("machine.dft", found("machine.asm"))
         Assert.Equal("bracket.dft", found("bracket.par"))

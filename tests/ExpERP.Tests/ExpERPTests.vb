@@ -108,8 +108,9 @@ Public Class ExpERPTests
 
     <Fact>
     Public Sub PartExportWritesOneNodeLineAndSeparatorsInValuesBecomeBlanks()
-        File.WriteAllText(Path.Combine(DataDir, "piped.par"), "part documentnumber=P-9 revision=A title=""Axle|long"" material=Steel")
-        Assert.Equal("", Transfer("piped.par", Output(ITransferOutputOptions.eOutputMode.OutputIndividual)).ErrorText)
+        Dim piped As String = Path.Combine(_Target, "prefs", "piped.par")
+        File.WriteAllText(piped, "part documentnumber=P-9 revision=A title=""Axle|long"" material=Steel")
+        Assert.Equal("", Transfer(piped, Output(ITransferOutputOptions.eOutputMode.OutputIndividual)).ErrorText)
         Assert.Equal({"Nodes_P-9_A_T.erp"}, FileNames())
         Assert.Equal("P-9|A|Axle long|Steel|ST|||False||piped.par", Lines("Nodes_.*")(1))
     End Sub
@@ -135,6 +136,25 @@ Public Class ExpERPTests
                       "Node_A-100_C_H-300_T.art", "Node_A-100_C_P-100_T.art", "Node_A-100_C_S-200_T.art"}, FileNames())
         Assert.Equal({BomLines(0), BomLines(5), BomLines(6)}, Lines("Bom_A-100_C_A-110_\d{14}\.list"))
         Assert.Equal({NodeLines(0), NodeLines(2)}, Lines("Node_A-100_C_S-200_\d{14}\.art"))
+    End Sub
+
+    ''' <summary>Two parts of one id: the tool asks whether to write anyway; No writes nothing.</summary>
+    <Fact>
+    Public Sub DuplicateIdAnsweredNoWritesNoFile()
+        Dim asked As New List(Of String)
+        Dim answer As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler answer.Tick, Sub()
+                                    For Each f In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Where(Function(b) b.GetType().Name = "MessageBoxForm").ToList()
+                                        asked.Add(f.Text)
+                                        f.DialogResult = Windows.Forms.DialogResult.No
+                                    Next
+                                End Sub
+        answer.Start()
+        Dim handler = Transfer("dupid.asm", Output(ITransferOutputOptions.eOutputMode.OutputIndividual))
+        answer.Stop()
+        Assert.Equal({"Export ERP"}, asked)
+        Assert.Equal("", handler.ErrorText)
+        Assert.Empty(Directory.GetFiles(_Target))
     End Sub
 
     ''' <summary>One element field of the given source and type read from a document (as written to the file).</summary>

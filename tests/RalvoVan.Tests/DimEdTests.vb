@@ -7,7 +7,8 @@ Public Class DimEdTests
         "dimension name=Dim30 type=igLinearDimension value=0.03 x1=0.02 y1=0.06 x2=0.05 y2=0.06" & vbLf &
         "dimension name=Back60 type=igLinearDimension value=0.06 x1=0.14 y1=0.06 x2=0.08 y2=0.06" & vbLf &
         "dimension name=Angle90 type=igAngularDimension value=1.5707963267948966 x1=0.16 y1=0.05 x2=0.18 y2=0.07" & vbLf &
-        "dimension name=Tol25 type=igLinearDimension value=0.025 x1=0.02 y1=0.18 x2=0.045 y2=0.18 upper="""" lower=""""" & vbLf
+        "dimension name=Tol25 type=igLinearDimension value=0.025 x1=0.02 y1=0.18 x2=0.045 y2=0.18 upper="""" lower=""""" & vbLf &
+        "dimension name=Unit25 type=igLinearDimension value=0.025 x1=0.02 y1=0.24 x2=0.045 y2=0.24 display=igDimUnitToleranceDisplay upper=0.1 lower=0.1" & vbLf
 
     ''' <summary>Opens the draft in a new stand-in application and initialises the tool with it.</summary>
     Private Shared Function Open(ByRef tool As RalvoVan.VALRETIATool) As SEStandIn.DraftDocument
@@ -27,13 +28,13 @@ Public Class DimEdTests
     End Function
 
     ''' <summary>Starts the command, chooses a function on its window and picks at each point.</summary>
-    Private Shared Sub RunJob(doc As SEStandIn.DraftDocument, tool As RalvoVan.VALRETIATool, group As String, button As String, ParamArray picks As Double())
+    Private Shared Sub RunJob(doc As SEStandIn.DraftDocument, tool As RalvoVan.VALRETIATool, group As String, button As String, count As String, ParamArray picks As Double())
         tool.StartCommand(0, CObj(doc))
         Application.DoEvents()
         Dim form As Form = Application.OpenForms.OfType(Of RalvoVan.frmMainGroups)().Single()
         CType(form.Controls.Find("hdr" & group, True)(0), CheckBox).Checked = True
         CType(form.Controls.Find("chkShowSum", True)(0), CheckBox).Checked = True
-        form.Controls.Find("txtDimCount", True)(0).Text = "3"
+        form.Controls.Find("txtDimCount", True)(0).Text = count
         CType(form.Controls.Find(button, True)(0), Button).PerformClick()
         Dim command = CType(doc.Application, SEStandIn.Application).Commands.Last()
         For i As Integer = 0 To picks.Length - 1 Step 2
@@ -48,7 +49,7 @@ Public Class DimEdTests
     Public Sub RepeatCountChosenOnTheWindowIsWrittenOnThePickedDimension()
         Dim tool As RalvoVan.VALRETIATool = Nothing
         Dim doc = Open(tool)
-        RunJob(doc, tool, "NGSpecial", "btn1202", 0.035, 0.06)
+        RunJob(doc, tool, "NGSpecial", "btn1202", "3", 0.035, 0.06)
         Assert.Equal("3 x 10 ( =", Dim1(doc, "Dim30").PrefixString)
         Assert.Equal(")", Dim1(doc, "Dim30").SuffixString)
     End Sub
@@ -58,8 +59,29 @@ Public Class DimEdTests
         Dim tool As RalvoVan.VALRETIATool = Nothing
         Dim doc = Open(tool)
         Dim before As String = doc.ToText()
-        RunJob(doc, tool, "NGReset", "btn1303", 0.3, 0.3)
+        RunJob(doc, tool, "NGReset", "btn1303", "3", 0.3, 0.3)
         Assert.Equal(before, doc.ToText())
+    End Sub
+
+    <Fact>
+    Public Sub TypedCountOfMinusOneIsRefusedAndChangesNothing()
+        Dim tool As RalvoVan.VALRETIATool = Nothing
+        Dim doc = Open(tool)
+        Dim before As String = doc.ToText()
+        RunJob(doc, tool, "NGSpecial", "btn1202", "-1", 0.035, 0.06)
+        Assert.Equal(before, doc.ToText())
+        Assert.Equal("The count must be a whole number of 1 or more", CType(doc.Application, SEStandIn.Application).StatusBar)
+    End Sub
+
+    <Fact>
+    Public Sub ToleranceOnAUnitToleranceDisplayFromMaintenancePack2On()
+        For Each version In {"219.00.03.105", Nothing}
+            Environment.SetEnvironmentVariable("SE_STANDIN_VERSION", version)
+            Dim tool As RalvoVan.VALRETIATool = Nothing
+            Dim doc = Open(tool)
+            RunJob(doc, tool, "NGDimType", "btn1401", "3", 0.03, 0.24)
+            Assert.Equal(If(version Is Nothing, DimDispTypeConstants.igDimUnitToleranceDisplay, DimDispTypeConstants.igDimToleranceDisplay), Dim1(doc, "Unit25").DisplayType)
+        Next
     End Sub
 
     <Fact>

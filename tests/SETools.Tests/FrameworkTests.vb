@@ -65,4 +65,26 @@ Public Class ProgramOptionsTests
         Assert.Equal({"a", "b"}, back.Items)
         Directory.Delete(dir, True)
     End Sub
+
+    <Theory>
+    <InlineData(ProgramOptions.OptTypePrivate.OptTypeXML)>
+    <InlineData(ProgramOptions.OptTypePrivate.OptTypeIni)>
+    Public Sub AListSavedShorterReadsBackShorter(type As ProgramOptions.OptTypePrivate)
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "setools-opt-" & Guid.NewGuid().ToString("N"))
+        Dim written As New ProgramOptions("SampleTool") With {.PrivatePath = dir, .PrivateOptType = type}
+        Dim opt As New SampleOptions()
+        written.AddPrivateOption(opt)
+        Assert.True(written.InitializePrivate())
+        opt.Items.AddRange({"a", "b", "c"})
+        written.SaveUserChanges()
+        opt.Items.RemoveRange(1, 2)
+        written.SaveUserChanges()
+
+        Dim reread As New ProgramOptions("SampleTool") With {.PrivatePath = dir, .PrivateOptType = type}
+        Dim back As New SampleOptions()
+        reread.AddPrivateOption(back)
+        Assert.True(reread.InitializePrivate())
+        Assert.Equal({"a"}, back.Items)
+        Directory.Delete(dir, True)
+    End Sub
 End Class

@@ -8,6 +8,77 @@ Public Class TranslationsTests
         Return New LangTranslationsEdit(file)
     End Function
 
+    Private ReadOnly _Messages As New List(Of String)
+
+    ''' <summary>
+    ''' The window as started in a working folder whose Preferences\Translations.xml is the shipped
+    ''' table with language IT (ID 3) and category TOOLS added, neither with translations.
+    ''' </summary>
+    Private Function OpenForm() As FormTransAdmin
+        Dim t As LangTranslationsEdit = OpenCopy()
+        t.AddLanguage("IT", "Italian")
+        t.AddCategory("TOOLS")
+        Environment.CurrentDirectory = Directory.CreateDirectory(Path.ChangeExtension(t.SourceFile, Nothing)).FullName
+        t.SaveToXMLFile(Path.Combine(Directory.CreateDirectory("Preferences").FullName, "Translations.xml"), True)
+        Dim form As New FormTransAdmin()
+        Answering(DialogResult.OK, Sub() form.Show())
+        Return form
+    End Function
+
+    ''' <summary>Runs the step, answering each message box it opens with the button; their texts are noted.</summary>
+    Private Sub Answering(answer As DialogResult, stepToRun As Action)
+        Using timer As New Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.GetType().Name = "MessageBoxForm" AndAlso o.Visible).ToList()
+                                           _Messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
+                                           f.DialogResult = answer
+                                       Next
+                                   End Sub
+            timer.Start()
+            stepToRun()
+        End Using
+    End Sub
+
+    ''' <summary>The language combo's entries as "name=ID", the category combo's as names.</summary>
+    Private Shared Function Items(cbo As ComboBox) As String()
+        Return cbo.Items.Cast(Of Object)().Select(Function(i) If(TypeOf i Is LangTranslationsEdit.CategoryTranslated, i.CatName, i.Name & "=" & i.Index)).Cast(Of String)().ToArray()
+    End Function
+
+    <Fact>
+    Public Sub LanguageBeforeAnotherIsDeletedAndTheOthersStay()
+        Using form As FormTransAdmin = OpenForm()
+            form.CboLang.SelectedIndex = 1 ' DE, ID 2
+            Answering(DialogResult.Yes, Sub() form.MenuDeleteLang.PerformClick())
+            Assert.Single(_Messages, Function(m) m.StartsWith("Sollen die Übersetzungen für ""German"""))
+            Assert.Equal({"EN=1", "IT=3"}, Items(form.CboLang))
+
+            form.BtnSave.PerformClick()
+            Dim saved As New LangTranslationsEdit(form.Translations.SourceFile)
+            Assert.Equal({"EN", "IT"}, saved.GetLanguages())
+            Dim shipped As LangTranslationsEdit = OpenCopy()
+            Assert.Equal(shipped.TranslationCount - shipped.TranslationCountByLanguage("DE"), saved.TranslationCount)
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData(DialogResult.Yes)>
+    <InlineData(DialogResult.No)>
+    Public Sub CategoryAndLanguageWithoutTranslationsAreAskedForAndDeletedAfterYes(answer As DialogResult)
+        Using form As FormTransAdmin = OpenForm()
+            form.CboCategory.SelectedIndex = 2 ' TOOLS
+            Answering(answer, Sub() form.MenuDeleteCat.PerformClick())
+            form.CboLang.SelectedIndex = 2 ' IT
+            Answering(answer, Sub() form.MenuDeleteLang.PerformClick())
+            Assert.Equal(2, _Messages.Where(Function(m) m.Contains("(0 Übersetzungen gefunden)")).Count())
+
+            Dim kept As Boolean = answer = DialogResult.No
+            Assert.Equal(kept, form.Translations.HasCategory("TOOLS"))
+            Assert.Equal(kept, form.Translations.HasLanguage("IT"))
+            Assert.Equal(kept, Items(form.CboCategory).Contains("TOOLS"))
+            Assert.Equal(kept, Items(form.CboLang).Contains("IT=3"))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub EditedTranslationIsSavedAndReadBack()
         Dim t As LangTranslationsEdit = OpenCopy()

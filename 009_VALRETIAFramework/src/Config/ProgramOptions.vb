@@ -675,6 +675,10 @@ Public Class ProgramOptions
                             SetProfileValueByType(TheProfile, ProfileSect, ProfileEntry & LstIdx.ToString, v)
                             LstIdx += 1
                         Next
+                        ' Old entries past the new end are removed (Entry0 always: reading may start at 1).
+                        While LstIdx = 0 OrElse TheProfile.HasEntry(ProfileSect, ProfileEntry & LstIdx.ToString)
+                            TheProfile.RemoveEntry(ProfileSect, ProfileEntry & LstIdx.ToString) : LstIdx += 1
+                        End While
                     Else
                         If Not (ValType.IsAbstract()) Then
                             'main part, stored in an ini-file in a "{ClassName>" construct
