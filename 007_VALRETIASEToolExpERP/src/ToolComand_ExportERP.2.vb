@@ -8,13 +8,13 @@ Imports VALRETIA.SolidEdge
 Imports VALRETIA.Framework
 
 Partial Class ToolComand_ExportERP
+    ' Left out (PLM_TRANSFER is never defined): these members need another transfer framework (SEFiles, a PLM transfer object, SEParser, TransferOutputFormatterXml, CmdStepListDef, CmdStepPar, VarValues) that is not part of the suite.
+#If PLM_TRANSFER Then
     ''' <summary>
     ''' Shared step parameter wrapping GetERPFileName. It stays Nothing until InitStepDelegates
     ''' runs.
     ''' </summary>
     Private Shared _GetSaveFileName As CmdStepPar
-    ' Left out (PLM_TRANSFER is never defined): these members need another transfer framework (SEFiles, a PLM transfer object, SEParser, TransferOutputFormatterXml, CmdStepListDef, VarValues) that is not part of the suite.
-#If PLM_TRANSFER Then
     ''' <summary>
     ''' The delegate funtion to get the ERP output file full name
     ''' </summary>
@@ -27,14 +27,12 @@ Partial Class ToolComand_ExportERP
     Delegate Function GetSaveFileName(ByVal Idx As Integer, ByVal CmdText As String, _
                    ByVal CmdList As CmdStepListDef.tCmdStepParList, _
                    ByVal VarVals As Framework.VarValues) As String
-#End If
 
     ''' <summary>
     ''' Shared step parameter wrapping Export_ERP. It is set together with _GetSaveFileName in
     ''' InitStepDelegates.
     ''' </summary>
     Private Shared _ExportERP As CmdStepPar
-#If PLM_TRANSFER Then
     ''' <summary>
     ''' The delegate funtion to export the ERP data
     ''' </summary>

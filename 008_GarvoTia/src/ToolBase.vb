@@ -1,4 +1,4 @@
-﻿Imports SolidEdgeConstants_VALRETIA
+Imports SolidEdgeConstants_VALRETIA
 Imports SolidEdgeFramework_VALRETIA
 Imports SolidEdgeFrameworkSupport_VALRETIA
 

@@ -57,9 +57,6 @@ namespace LumenWorks.Framework.IO.Csv
         /// <summary>Number of fields of a record (taken from the first record or the headers).</summary>
         public int FieldCount { get { EnsureInitialized(); return Math.Max(_fieldCount, MinFieldCount); } }
 
-        /// <summary>Index of the current record (0 = first record after the headers), -1 before the first.</summary>
-        public long CurrentRecordIndex { get { return _recordIndex; } }
-
         public string[] GetFieldHeaders() { EnsureInitialized(); return (string[])_headers.Clone(); }
 
         public bool ReadNextRecord()

@@ -14,16 +14,7 @@ namespace BrightIdeasSoftware
     public class DataListView : ObjectListView
     {
         private object dataSource;
-        private string dataMember = string.Empty;
         private IBindingList boundList;
-
-        public DataListView()
-        {
-            AutoGenerateColumns = true;
-        }
-
-        /// <summary>When on, setting DataSource makes columns for the source's properties that no column shows.</summary>
-        public bool AutoGenerateColumns { get; set; }
 
         [AttributeProvider(typeof(IListSource)), RefreshProperties(RefreshProperties.Repaint)]
         public virtual object DataSource
@@ -32,16 +23,6 @@ namespace BrightIdeasSoftware
             set
             {
                 dataSource = value;
-                RebindDataSource();
-            }
-        }
-
-        public virtual string DataMember
-        {
-            get { return dataMember; }
-            set
-            {
-                dataMember = value ?? string.Empty;
                 RebindDataSource();
             }
         }
@@ -55,8 +36,8 @@ namespace BrightIdeasSoftware
                 SetObjects(null);
                 return;
             }
-            IEnumerable rows = ListBindingHelper.GetList(dataSource, dataMember) as IEnumerable;
-            if (AutoGenerateColumns && !DesignMode) CreateColumnsFromSource(rows);
+            IEnumerable rows = ListBindingHelper.GetList(dataSource) as IEnumerable;
+            if (!DesignMode) CreateColumnsFromSource(rows);
             boundList = rows as IBindingList;
             if (boundList != null) boundList.ListChanged += BoundListChanged;
             SetObjects(rows, true);

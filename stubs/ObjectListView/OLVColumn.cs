@@ -9,15 +9,12 @@ using System.Windows.Forms;
 
 namespace BrightIdeasSoftware
 {
-    public delegate object AspectGetterDelegate(object rowObject);
-    public delegate void AspectPutterDelegate(object rowObject, object newValue);
     public delegate string AspectToStringConverterDelegate(object value);
     public delegate object ImageGetterDelegate(object rowObject);
 
     public class OLVColumn : ColumnHeader
     {
         private int minimumWidth = -1;
-        private int maximumWidth = -1;
         private string headerImageKey;
 
         public OLVColumn()
@@ -35,9 +32,6 @@ namespace BrightIdeasSoftware
         }
 
         public string AspectName { get; set; }
-        public string AspectToStringFormat { get; set; }
-        public AspectGetterDelegate AspectGetter { get; set; }
-        public AspectPutterDelegate AspectPutter { get; set; }
         public AspectToStringConverterDelegate AspectToStringConverter { get; set; }
         public ImageGetterDelegate ImageGetter { get; set; }
 
@@ -67,32 +61,15 @@ namespace BrightIdeasSoftware
             }
         }
 
-        public int MaximumWidth
-        {
-            get { return maximumWidth; }
-            set
-            {
-                maximumWidth = value;
-                if (value >= 0 && Width > value) Width = value;
-            }
-        }
-
-        /// <summary>The width clamped into MinimumWidth..MaximumWidth.</summary>
+        /// <summary>The width raised to MinimumWidth.</summary>
         internal int ClampWidth(int width)
         {
             if (minimumWidth >= 0 && width < minimumWidth) width = minimumWidth;
-            if (maximumWidth >= 0 && width > maximumWidth) width = maximumWidth;
             return width;
         }
 
         /// <summary>The aspect value of the row object for this column.</summary>
         public object GetValue(object rowObject)
-        {
-            if (AspectGetter != null) return AspectGetter(rowObject);
-            return GetAspectByName(rowObject);
-        }
-
-        public object GetAspectByName(object rowObject)
         {
             if (rowObject == null || string.IsNullOrEmpty(AspectName)) return null;
             object target = rowObject;
@@ -104,18 +81,10 @@ namespace BrightIdeasSoftware
             return target;
         }
 
-        /// <summary>The text shown in the cell for the row object.</summary>
-        public string GetStringValue(object rowObject)
-        {
-            return ValueToString(GetValue(rowObject));
-        }
-
         public string ValueToString(object value)
         {
             if (AspectToStringConverter != null) return AspectToStringConverter(value) ?? string.Empty;
             if (value == null || value == DBNull.Value) return string.Empty;
-            if (!string.IsNullOrEmpty(AspectToStringFormat))
-                return string.Format(AspectToStringFormat, value);
             return Convert.ToString(value, CultureInfo.CurrentCulture);
         }
 
@@ -127,12 +96,6 @@ namespace BrightIdeasSoftware
 
         /// <summary>Writes a new aspect value into the row object.</summary>
         public void PutValue(object rowObject, object newValue)
-        {
-            if (AspectPutter != null) { AspectPutter(rowObject, newValue); return; }
-            PutAspectByName(rowObject, newValue);
-        }
-
-        public void PutAspectByName(object rowObject, object newValue)
         {
             if (rowObject == null || string.IsNullOrEmpty(AspectName)) return;
             string[] parts = AspectName.Split('.');
@@ -148,7 +111,6 @@ namespace BrightIdeasSoftware
         /// <summary>True when the aspect can be written back.</summary>
         internal bool CanPutValue(object rowObject)
         {
-            if (AspectPutter != null) return true;
             if (rowObject == null || string.IsNullOrEmpty(AspectName)) return false;
             string[] parts = AspectName.Split('.');
             object target = rowObject;

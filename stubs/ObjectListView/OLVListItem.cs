@@ -22,8 +22,6 @@ namespace BrightIdeasSoftware
 
     public class OLVListSubItem : ListViewItem.ListViewSubItem
     {
-        public OLVListSubItem() { }
-
         public OLVListSubItem(object modelValue, string text, object imageSelector)
         {
             ModelValue = modelValue;

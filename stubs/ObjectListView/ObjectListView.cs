@@ -54,19 +54,13 @@ namespace BrightIdeasSoftware
 
         public event EventHandler<FormatRowEventArgs> FormatRow;
         public event EventHandler<FormatCellEventArgs> FormatCell;
-        public event EventHandler<CellEditEventArgs> CellEditStarting;
-        public event EventHandler<CellEditEventArgs> CellEditFinishing;
         public event EventHandler<CellEditEventArgs> CellEditFinished;
         public event EventHandler<CellRightClickEventArgs> CellRightClick;
-        public event EventHandler<HyperlinkClickedEventArgs> HyperlinkClicked;
 
         protected virtual void OnFormatRow(FormatRowEventArgs args) { FormatRow?.Invoke(this, args); }
         protected virtual void OnFormatCell(FormatCellEventArgs args) { FormatCell?.Invoke(this, args); }
-        protected virtual void OnCellEditStarting(CellEditEventArgs args) { CellEditStarting?.Invoke(this, args); }
-        protected virtual void OnCellEditFinishing(CellEditEventArgs args) { CellEditFinishing?.Invoke(this, args); }
         protected virtual void OnCellEditFinished(CellEditEventArgs args) { CellEditFinished?.Invoke(this, args); }
         protected virtual void OnCellRightClick(CellRightClickEventArgs args) { CellRightClick?.Invoke(this, args); }
-        protected virtual void OnHyperlinkClicked(HyperlinkClickedEventArgs args) { HyperlinkClicked?.Invoke(this, args); }
 
         #endregion
 
@@ -74,15 +68,11 @@ namespace BrightIdeasSoftware
 
         public bool UseExplorerTheme { get; set; }
         public bool UseTranslucentSelection { get; set; }
-        public bool UseTranslucentHotItem { get; set; }
         public Color HighlightBackgroundColor { get; set; }
         public Color HighlightForegroundColor { get; set; }
         public Color AlternateRowBackColor { get; set; }
-        /// <summary>When on, every second row gets AlternateRowBackColor.</summary>
-        public bool UseAlternatingBackColors { get; set; }
         public bool HasCollapsibleGroups { get; set; }
         public bool ShowSortIndicators { get; set; }
-        public bool ShowImagesOnSubItems { get; set; }
         public bool CellEditUseWholeCell { get; set; }
         private bool useHyperlinks;
 
@@ -173,7 +163,6 @@ namespace BrightIdeasSoftware
         public virtual IEnumerable Objects
         {
             get { return objects; }
-            set { SetObjects(value); }
         }
 
         public virtual void SetObjects(IEnumerable collection)
@@ -189,54 +178,6 @@ namespace BrightIdeasSoftware
             BuildList(preserveState);
         }
 
-        public virtual void AddObject(object modelObject)
-        {
-            AddObjects(new[] { modelObject });
-        }
-
-        public virtual void AddObjects(ICollection modelObjects)
-        {
-            if (modelObjects == null) return;
-            FinishCellEdit();
-            var added = new List<ListViewItem>();
-            foreach (object model in modelObjects)
-            {
-                added.Add(MakeListViewItem(model, objects.Count));
-                objects.Add(model);
-            }
-            Items.AddRange(added.ToArray());
-            if (sortOrder != SortOrder.None) BuildList(true);
-        }
-
-        public virtual void RemoveObject(object modelObject)
-        {
-            RemoveObjects(new[] { modelObject });
-        }
-
-        public virtual void RemoveObjects(ICollection modelObjects)
-        {
-            if (modelObjects == null) return;
-            FinishCellEdit();
-            foreach (object model in modelObjects)
-            {
-                objects.Remove(model);
-                OLVListItem item = ModelToItem(model);
-                if (item != null) Items.Remove(item);
-                modelToItem.Remove(model);
-            }
-        }
-
-        public virtual void ClearObjects()
-        {
-            SetObjects(null);
-        }
-
-        /// <summary>Builds the rows again from the objects.</summary>
-        public virtual void BuildList()
-        {
-            BuildList(true);
-        }
-
         public virtual void BuildList(bool preserveState)
         {
             HashSet<object> checkedModels = null;
@@ -244,7 +185,7 @@ namespace BrightIdeasSoftware
             if (preserveState)
             {
                 checkedModels = new HashSet<object>(CheckedObjects.Cast<object>());
-                selectedModels = new HashSet<object>(SelectedObjects.Cast<object>());
+                selectedModels = new HashSet<object>(SelectedItems.OfType<OLVListItem>().Select(i => i.RowObject));
             }
             BeginUpdate();
             try
@@ -255,7 +196,7 @@ namespace BrightIdeasSoftware
                 var items = new ListViewItem[shown.Count];
                 for (int i = 0; i < shown.Count; i++)
                 {
-                    OLVListItem item = MakeListViewItem(shown[i], i);
+                    OLVListItem item = MakeListViewItem(shown[i]);
                     if (checkedModels != null && shown[i] != null && checkedModels.Contains(shown[i])) item.Checked = true;
                     items[i] = item;
                 }
@@ -274,7 +215,7 @@ namespace BrightIdeasSoftware
         }
 
         /// <summary>Makes the row for a model object: one cell per shown column, then FormatRow/FormatCell.</summary>
-        protected virtual OLVListItem MakeListViewItem(object model, int rowIndex)
+        protected virtual OLVListItem MakeListViewItem(object model)
         {
             var item = new OLVListItem(model);
             if (model != null) modelToItem[model] = item;
@@ -316,10 +257,7 @@ namespace BrightIdeasSoftware
                 }
             }
 
-            if (UseAlternatingBackColors && rowIndex % 2 == 1 && !AlternateRowBackColor.IsEmpty)
-                item.BackColor = AlternateRowBackColor;
-
-            var rowArgs = new FormatRowEventArgs { ListView = this, Item = item, RowIndex = rowIndex, UseCellFormatEvents = UseCellFormatEvents };
+            var rowArgs = new FormatRowEventArgs { Item = item, UseCellFormatEvents = UseCellFormatEvents };
             OnFormatRow(rowArgs);
 
             if (rowArgs.UseCellFormatEvents || hasLinks)
@@ -345,11 +283,7 @@ namespace BrightIdeasSoftware
                     {
                         OnFormatCell(new FormatCellEventArgs
                         {
-                            ListView = this,
                             Item = item,
-                            RowIndex = rowIndex,
-                            UseCellFormatEvents = true,
-                            ColumnIndex = i,
                             Column = Columns[i] as OLVColumn,
                             SubItem = item.GetSubItem(i)
                         });
@@ -376,17 +310,11 @@ namespace BrightIdeasSoftware
             if (item != null) RefreshItem(item);
         }
 
-        public virtual void RefreshObjects(IList modelObjects)
-        {
-            if (modelObjects == null) return;
-            foreach (object model in modelObjects) RefreshObject(model);
-        }
-
         /// <summary>Rebuilds the cells of the row in place (the OLVListItem stays the same object).</summary>
         public virtual void RefreshItem(OLVListItem item)
         {
             if (item == null) return;
-            OLVListItem fresh = MakeListViewItem(item.RowObject, item.Index < 0 ? 0 : item.Index);
+            OLVListItem fresh = MakeListViewItem(item.RowObject);
             if (item.RowObject != null) modelToItem[item.RowObject] = item;
             item.UseItemStyleForSubItems = fresh.UseItemStyleForSubItems;
             item.BackColor = fresh.BackColor;
@@ -420,17 +348,9 @@ namespace BrightIdeasSoftware
             Invalidate(item.Bounds);
         }
 
-        public int GetItemCount() { return Items.Count; }
-
         public OLVListItem GetItem(int index)
         {
             return index >= 0 && index < Items.Count ? Items[index] as OLVListItem : null;
-        }
-
-        public object GetModelObject(int index)
-        {
-            OLVListItem item = GetItem(index);
-            return item != null ? item.RowObject : null;
         }
 
         /// <summary>The row that shows the model object, or null.</summary>
@@ -447,19 +367,9 @@ namespace BrightIdeasSoftware
             return null;
         }
 
-        public int IndexOf(object modelObject)
-        {
-            OLVListItem item = ModelToItem(modelObject);
-            return item != null ? item.Index : -1;
-        }
-
         #endregion
 
         #region Sorting
-
-        /// <summary>The column the rows are sorted by (a click on a Sortable column's header sorts), or null.</summary>
-        public OLVColumn PrimarySortColumn { get { return sortColumn; } }
-        public SortOrder PrimarySortOrder { get { return sortOrder; } }
 
         /// <summary>Shows the rows ordered by the column's aspect values (the objects keep their order).</summary>
         public virtual void Sort(OLVColumn column, SortOrder order)
@@ -519,26 +429,6 @@ namespace BrightIdeasSoftware
                 }
                 return list;
             }
-            set
-            {
-                var wanted = new HashSet<object>((value ?? new ArrayList()).Cast<object>().Where(o => o != null));
-                foreach (ListViewItem lvi in Items)
-                {
-                    var olvi = lvi as OLVListItem;
-                    if (olvi != null) olvi.Checked = olvi.RowObject != null && wanted.Contains(olvi.RowObject);
-                }
-            }
-        }
-
-        [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        public virtual object CheckedObject
-        {
-            get
-            {
-                IList list = CheckedObjects;
-                return list.Count == 1 ? list[0] : null;
-            }
-            set { CheckedObjects = value == null ? null : new ArrayList { value }; }
         }
 
         public virtual void CheckObject(object modelObject) { SetChecked(modelObject, true); }
@@ -548,12 +438,6 @@ namespace BrightIdeasSoftware
         {
             OLVListItem item = ModelToItem(modelObject);
             if (item != null) item.Checked = !item.Checked;
-        }
-
-        public virtual bool IsChecked(object modelObject)
-        {
-            OLVListItem item = ModelToItem(modelObject);
-            return item != null && item.Checked;
         }
 
         public virtual void CheckAll() { SetAllChecked(true); }
@@ -588,57 +472,7 @@ namespace BrightIdeasSoftware
         public virtual OLVListItem SelectedItem
         {
             get { return SelectedIndices.Count == 1 ? GetItem(SelectedIndices[0]) : null; }
-            set
-            {
-                SelectedIndices.Clear();
-                if (value != null && value.ListView == this)
-                {
-                    value.Selected = true;
-                    value.Focused = true;
-                    value.EnsureVisible();
-                }
-            }
         }
-
-        /// <summary>The model of the selected row when exactly one is; null otherwise.</summary>
-        [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        public virtual object SelectedObject
-        {
-            get
-            {
-                OLVListItem item = SelectedItem;
-                return item != null ? item.RowObject : null;
-            }
-            set { SelectedItem = ModelToItem(value); }
-        }
-
-        [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        public virtual IList SelectedObjects
-        {
-            get
-            {
-                var list = new ArrayList();
-                foreach (int index in SelectedIndices)
-                {
-                    OLVListItem item = GetItem(index);
-                    if (item != null) list.Add(item.RowObject);
-                }
-                return list;
-            }
-            set
-            {
-                SelectedIndices.Clear();
-                if (value == null) return;
-                foreach (object model in value)
-                {
-                    OLVListItem item = ModelToItem(model);
-                    if (item != null) item.Selected = true;
-                }
-            }
-        }
-
-        public virtual void SelectObject(object modelObject) { SelectedObject = modelObject; }
-        public virtual void SelectObjects(IList modelObjects) { SelectedObjects = modelObjects; }
 
         protected override void OnSelectedIndexChanged(EventArgs e)
         {
@@ -702,15 +536,11 @@ namespace BrightIdeasSoftware
             HitCell(client, out item, out columnIndex, out bounds);
             return new T
             {
-                ListView = this,
                 Item = item,
                 Model = item != null ? item.RowObject : null,
-                RowIndex = item != null ? item.Index : -1,
                 ColumnIndex = columnIndex,
                 Column = GetColumn(columnIndex),
-                SubItem = item != null ? item.GetSubItem(columnIndex) : null,
-                Location = client,
-                ModifierKeys = Control.ModifierKeys
+                SubItem = item != null ? item.GetSubItem(columnIndex) : null
             };
         }
 
@@ -750,14 +580,12 @@ namespace BrightIdeasSoftware
             if (Math.Abs(client.X - mouseDownAt.X) > SystemInformation.DragSize.Width ||
                 Math.Abs(client.Y - mouseDownAt.Y) > SystemInformation.DragSize.Height) return;
 
-            var args = MakeCellArgs<HyperlinkClickedEventArgs>(client);
+            var args = MakeCellArgs<CellEventArgs>(client);
             if (args.Item == null || args.Column == null) return;
 
             if (args.SubItem != null && args.SubItem.Url != null && UseHyperlinks && args.Column.Hyperlink)
             {
-                args.Url = args.SubItem.Url;
-                OnHyperlinkClicked(args);
-                if (!args.Handled) OpenUrl(args.Url);
+                OpenUrl(args.SubItem.Url);
                 return;
             }
 
@@ -856,7 +684,6 @@ namespace BrightIdeasSoftware
                 args.Item.Focused = true;
             }
             OnCellRightClick(args);
-            if (args.Handled) return true;
             if (args.MenuStrip != null)
             {
                 args.MenuStrip.Show(this, client);
@@ -895,14 +722,8 @@ namespace BrightIdeasSoftware
             OLVColumn column = GetColumn(columnIndex);
             Rectangle bounds = CellBounds(item, columnIndex);
             var editor = new TextBox { BorderStyle = BorderStyle.FixedSingle };
-            var args = new CellEditEventArgs(column, editor, bounds, item, columnIndex) { ListView = this };
+            var args = new CellEditEventArgs(column, editor, bounds, item);
             editor.Text = args.Value == null || args.Value == DBNull.Value ? string.Empty : Convert.ToString(args.Value);
-            OnCellEditStarting(args);
-            if (args.Cancel)
-            {
-                if (args.AutoDispose) args.Control.Dispose();
-                return;
-            }
             cellEdit = args;
             Control control = args.Control;
             control.Bounds = args.CellBounds;
@@ -935,42 +756,35 @@ namespace BrightIdeasSoftware
             FinishCellEdit();
         }
 
-        /// <summary>Ends the edit: CellEditFinishing, then (unless cancelled) the new value is written to the aspect, then CellEditFinished.</summary>
+        /// <summary>Ends the edit: the new value is written to the aspect, then CellEditFinished.</summary>
         public virtual void FinishCellEdit()
         {
             CellEditEventArgs args = cellEdit;
             if (args == null) return;
             cellEdit = null;
-            args.NewValue = GetControlValue(args.Control);
-            OnCellEditFinishing(args);
-            if (!args.Cancel)
+            args.NewValue = args.Control.Text;
+            try
             {
-                try
-                {
-                    args.Column.PutValue(args.RowObject, args.NewValue);
-                }
-                catch (Exception ex)
-                {
-                    // A value the aspect cannot take leaves the model as it was.
-                    Trace.WriteLine("ObjectListView: cannot set " + args.Column.AspectName + ": " + ex.Message);
-                    args.Cancel = true;
-                    args.NewValue = args.Value;
-                }
-                if (args.ListViewItem.ListView == this) RefreshItem(args.ListViewItem);
+                args.Column.PutValue(args.RowObject, args.NewValue);
             }
+            catch (Exception ex)
+            {
+                // A value the aspect cannot take leaves the model as it was.
+                Trace.WriteLine("ObjectListView: cannot set " + args.Column.AspectName + ": " + ex.Message);
+                args.NewValue = args.Value;
+            }
+            if (args.ListViewItem.ListView == this) RefreshItem(args.ListViewItem);
             CleanupEditor(args);
             OnCellEditFinished(args);
         }
 
-        /// <summary>Drops the edit: the model keeps its value; CellEditFinishing/Finished come with Cancel set and NewValue equal to Value.</summary>
+        /// <summary>Drops the edit: the model keeps its value; CellEditFinished comes with NewValue equal to Value.</summary>
         public virtual void CancelCellEdit()
         {
             CellEditEventArgs args = cellEdit;
             if (args == null) return;
             cellEdit = null;
-            args.Cancel = true;
             args.NewValue = args.Value;
-            OnCellEditFinishing(args);
             CleanupEditor(args);
             OnCellEditFinished(args);
         }
@@ -984,20 +798,8 @@ namespace BrightIdeasSoftware
             control.LostFocus -= EditorLeave;
             bool hadFocus = control.ContainsFocus;
             Controls.Remove(control);
-            if (args.AutoDispose) control.Dispose();
+            control.Dispose();
             if (hadFocus) Focus();
-        }
-
-        protected virtual object GetControlValue(Control control)
-        {
-            if (control == null) return null;
-            var check = control as CheckBox;
-            if (check != null) return check.Checked;
-            var number = control as NumericUpDown;
-            if (number != null) return number.Value;
-            var combo = control as ComboBox;
-            if (combo != null && combo.SelectedValue != null) return combo.SelectedValue;
-            return control.Text;
         }
 
         protected override void OnResize(EventArgs e)
@@ -1174,16 +976,12 @@ namespace BrightIdeasSoftware
 
         #region ISupportInitialize
 
-        public bool Initializing { get; private set; }
-
         void ISupportInitialize.BeginInit()
         {
-            Initializing = true;
         }
 
         void ISupportInitialize.EndInit()
         {
-            Initializing = false;
             if (allColumns.Count == 0) allColumns.AddRange(Columns.OfType<OLVColumn>());
         }
 

@@ -63,10 +63,6 @@ namespace SEStandIn
             if (Running && Idle != null) Idle(0, ref more);
         }
 
-        public void RaiseDeactivate() { if (Running && Deactivate != null) Deactivate(); }
-
-        public void RaiseActivate() { if (Running && Activate != null) Activate(); }
-
         public void RaiseKeyPress(short key)
         {
             if (KeyDown != null) KeyDown(ref key, 0);
@@ -128,9 +124,6 @@ namespace SEStandIn
                     break;
                 case "down":
                     if (MouseDown != null) MouseDown(button, 0, x, y, 0.0, window, 0, graphic);
-                    break;
-                case "dblclick":
-                    if (MouseDblClick != null) MouseDblClick(button, 0, x, y, 0.0, window, 0, graphic);
                     break;
                 default:
                     if (MouseDown != null) MouseDown(button, 0, x, y, 0.0, window, 0, graphic);

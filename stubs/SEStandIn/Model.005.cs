@@ -1,10 +1,11 @@
 // Part of the SE stand-in (stubs/SEStandIn): Solid Edge is a host program and is not rebuilt.
 // The members that the 005 library (VALRETIA.SolidEdge: DraftBoundary, SE_2dArea,
 // SECoordinateSystems, SEAttributes, SEVariables) calls on sheets, groups, dimensions and model
-// documents, implemented plainly: a sheet's line strings, text boxes, balloons and block
-// occurrences are the elements of those kinds it holds (no document-file kind reads them yet, so
-// they are empty), its setup is the A4 landscape default and it shows no background; coordinate
-// systems are kept by name; references and 3D relations are recorded as they are added.
+// documents: a sheet's line strings, text boxes, balloons and block occurrences are the elements
+// of those kinds it holds (their document-file lines: Draft.005b.cs), its setup is its `setup`
+// line or the A4 landscape default, its background the sheet that line names; a dimension's
+// Expose and a coordinate system's geometry are in Model.005b.cs; assembly references and 3D
+// relations are recorded as they are added.
 namespace SEStandIn
 {
     using System;
