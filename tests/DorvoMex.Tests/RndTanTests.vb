@@ -27,27 +27,16 @@ Public Class RndTanTests
         Dim appObj As Object = app
         Assert.True(tool.InitializeToolEx("en-US", appObj, ""))
         tool.StartCommand(0, CObj(doc))
-        Using answer As New Timer With {.Interval = 50}
-            AddHandler answer.Tick, AddressOf AnswerMessageBox
-            answer.Start()
-            For i As Integer = 0 To picks.Length - 1 Step 2
-                app.Commands.Last().StandInMouse.Pick("click", CShort(If(picks(i) < 0, 2, 1)), Math.Abs(picks(i)), picks(i + 1))
-            Next
-        End Using
+        _Messages.AddRange(Answering(DialogResult.OK, Sub()
+                                                          For i As Integer = 0 To picks.Length - 1 Step 2
+                                                              app.Commands.Last().StandInMouse.Pick("click", CShort(If(picks(i) < 0, 2, 1)), Math.Abs(picks(i)), picks(i + 1))
+                                                          Next
+                                                      End Sub))
         app.Commands.Last().Done = True
         tool.TerminateTool()
         IO.File.Delete(file)
         Return doc
     End Function
-
-    ''' <summary>Notes the text of an open message box and closes it with OK.</summary>
-    Private Sub AnswerMessageBox(sender As Object, e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If f.GetType().Name <> "MessageBoxForm" OrElse Not f.Visible Then Continue For
-            _Messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
-            f.DialogResult = DialogResult.OK
-        Next
-    End Sub
 
     ''' <summary>The sheet the tool draws on: the active sheet, or the drawing view's own sheet.</summary>
     Private Shared Function Target(doc As SEStandIn.DraftDocument, inView As Boolean) As SEStandIn.Sheet

@@ -141,18 +141,9 @@ Public Class ExpERPTests
     ''' <summary>Two parts of one id: the tool asks whether to write anyway; No writes nothing.</summary>
     <Fact>
     Public Sub DuplicateIdAnsweredNoWritesNoFile()
-        Dim asked As New List(Of String)
-        Dim answer As New Windows.Forms.Timer With {.Interval = 50}
-        AddHandler answer.Tick, Sub()
-                                    For Each f In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Where(Function(b) b.GetType().Name = "MessageBoxForm").ToList()
-                                        asked.Add(f.Text)
-                                        f.DialogResult = Windows.Forms.DialogResult.No
-                                    Next
-                                End Sub
-        answer.Start()
-        Dim handler = Transfer("dupid.asm", Output(ITransferOutputOptions.eOutputMode.OutputIndividual))
-        answer.Stop()
-        Assert.Equal({"Export ERP"}, asked)
+        Dim handler As TransferHandler = Nothing
+        Dim asked = Answering(Windows.Forms.DialogResult.No, Sub() handler = Transfer("dupid.asm", Output(ITransferOutputOptions.eOutputMode.OutputIndividual)))
+        Assert.Contains("ID P-100 in bracket2.par is already used in bracket.par", Assert.Single(asked))
         Assert.Equal("", handler.ErrorText)
         Assert.Empty(Directory.GetFiles(_Target))
     End Sub

@@ -58,19 +58,8 @@ Public Class LicensingTests
     ''' <summary>Export ERP's global preference classes read from the shipped Preferences/ExpERP.xml (no version entry).</summary>
     <Fact>
     Public Sub ExpERPPreferencesOpenWithoutVersionMismatch()
-        Dim boxes As New List(Of String)
-        Dim closer As New Windows.Forms.Timer With {.Interval = 50}
-        AddHandler closer.Tick, Sub()
-                                    For Each f In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Where(Function(b) b.GetType().Name = "MessageBoxForm").ToList()
-                                        boxes.Add(f.Text)
-                                        f.Close()
-                                    Next
-                                End Sub
-        closer.Start()
         Dim prefs As New Licensing.Preferences With {.Tools = LoadTools(), .ToolKey = 12, .MsgNLS = New VALRETIA.Framework.Text.NLS(), .EditMode = False}
-        prefs.InitForm()
-        closer.Stop()
-        Assert.Empty(boxes)
+        Assert.Empty(Answering(Windows.Forms.DialogResult.OK, Sub() prefs.InitForm()))
         Assert.True(prefs.IsInitialized)
     End Sub
 End Class

@@ -21,23 +21,9 @@ Public Class TranslationsTests
         Environment.CurrentDirectory = Directory.CreateDirectory(Path.ChangeExtension(t.SourceFile, Nothing)).FullName
         t.SaveToXMLFile(Path.Combine(Directory.CreateDirectory("Preferences").FullName, "Translations.xml"), True)
         Dim form As New FormTransAdmin()
-        Answering(DialogResult.OK, Sub() form.Show())
+        _Messages.AddRange(Answering(DialogResult.OK, Sub() form.Show()))
         Return form
     End Function
-
-    ''' <summary>Runs the step, answering each message box it opens with the button; their texts are noted.</summary>
-    Private Sub Answering(answer As DialogResult, stepToRun As Action)
-        Using timer As New Timer With {.Interval = 50}
-            AddHandler timer.Tick, Sub()
-                                       For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.GetType().Name = "MessageBoxForm" AndAlso o.Visible).ToList()
-                                           _Messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
-                                           f.DialogResult = answer
-                                       Next
-                                   End Sub
-            timer.Start()
-            stepToRun()
-        End Using
-    End Sub
 
     ''' <summary>The language combo's entries as "name=ID", the category combo's as names.</summary>
     Private Shared Function Items(cbo As ComboBox) As String()
@@ -48,7 +34,7 @@ Public Class TranslationsTests
     Public Sub LanguageBeforeAnotherIsDeletedAndTheOthersStay()
         Using form As FormTransAdmin = OpenForm()
             form.CboLang.SelectedIndex = 1 ' DE, ID 2
-            Answering(DialogResult.Yes, Sub() form.MenuDeleteLang.PerformClick())
+            _Messages.AddRange(Answering(DialogResult.Yes, Sub() form.MenuDeleteLang.PerformClick()))
             Assert.Single(_Messages, Function(m) m.StartsWith("Sollen die Übersetzungen für ""German"""))
             Assert.Equal({"EN=1", "IT=3"}, Items(form.CboLang))
 
@@ -66,9 +52,9 @@ Public Class TranslationsTests
     Public Sub CategoryAndLanguageWithoutTranslationsAreAskedForAndDeletedAfterYes(answer As DialogResult)
         Using form As FormTransAdmin = OpenForm()
             form.CboCategory.SelectedIndex = 2 ' TOOLS
-            Answering(answer, Sub() form.MenuDeleteCat.PerformClick())
+            _Messages.AddRange(Answering(answer, Sub() form.MenuDeleteCat.PerformClick()))
             form.CboLang.SelectedIndex = 2 ' IT
-            Answering(answer, Sub() form.MenuDeleteLang.PerformClick())
+            _Messages.AddRange(Answering(answer, Sub() form.MenuDeleteLang.PerformClick()))
             Assert.Equal(2, _Messages.Where(Function(m) m.Contains("(0 Übersetzungen gefunden)")).Count())
 
             Dim kept As Boolean = answer = DialogResult.No
