@@ -146,7 +146,7 @@ namespace VALRETIA.SolidEdge.Basic
 
                 _Value = Math.Round(_Value, 8);
             }
-            catch { }
+            catch { _DimError = true; _DimErrorStatus = DimStatusConstants.igDimCriticalError; }
         }
 
         private bool GetAngularFlag(Dimension SEDim)
