@@ -28,6 +28,8 @@ namespace VALRETIA.SolidEdge.Basic
             else if (MeasureSystem == MeasureSystemType.Inch)
             { _csv = new CsvReader(new StreamReader(this.HolesFileName), false, ';', '\x0014', '\x0014', '\\', ValueTrimmingOptions.UnquotedOnly ^ ValueTrimmingOptions.QuotedOnly, "BeginInch", "EndInch"); }
             else { _csv?.Dispose(); _csv = null; return null; }
+            try
+            {
             if (_csv.FieldCount == 5)
             {
                 List<string> LTypes = new List<string>();
@@ -37,6 +39,8 @@ namespace VALRETIA.SolidEdge.Basic
                 return LTypes;
             }
             else { _csv.Dispose(); _csv = null; return null; }
+            }
+            finally { if (_csv != null) { _csv.Dispose(); _csv = null; } }
         }
         public List<string> GetThreadClasses(double Diameter)
         {
@@ -45,6 +49,8 @@ namespace VALRETIA.SolidEdge.Basic
             else if (this.MeasureSystem == MeasureSystemType.Inch)
             { _csv = new CsvReader(new StreamReader(this.HolesFileName), false, ';', '\x0014', '\x0014', '\\', ValueTrimmingOptions.UnquotedOnly ^ ValueTrimmingOptions.QuotedOnly, "BeginInch", "EndInch"); }
             else { _csv?.Dispose(); _csv = null; return null; }
+            try
+            {
             if (_csv.FieldCount == 5)
             {
                 List<string> LClass = new List<string>();
@@ -58,6 +64,8 @@ namespace VALRETIA.SolidEdge.Basic
                 return LClass;
             }
             else { _csv.Dispose(); _csv = null; return null; }
+            }
+            finally { if (_csv != null) { _csv.Dispose(); _csv = null; } }
 
         }
         private bool DiameterMatch(double SearchDiameter, string TableField)
