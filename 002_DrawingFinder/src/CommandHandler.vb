@@ -361,7 +361,7 @@ Partial Friend Class CommandHandler
             End If
             ' reset postaction and status bar, a new command can change anything in the meantime
             ToolBase.SetStatusBar(_SEApp, "")
-            RemoveAllHandlers(_CmdDefinition.DoDialog, _CmdDefinition.DoMouseEvents, _CmdDefinition.DoKeyboardEvents)
+            RemoveAllHandlers(_CmdDefinition.DoDialog Or _CmdDefinition.DoCommandBar, _CmdDefinition.DoMouseEvents, _CmdDefinition.DoKeyboardEvents)
         Catch ex As Exception
         End Try
 
@@ -387,13 +387,13 @@ Partial Friend Class CommandHandler
             FormToTop()
             Return
         End If
-        ' A command bar hidden here is never shown again by this handler, because FormToTop only
-        ' raises visible forms.
+        ' A command bar hidden here is shown again once the host leaves WindowState 1.
         If CmdDefinition.DoCommandBar Then
             If _SEApp.WindowState = 1 Then
                 FormSwitchDisplay(False)
                 Return
             End If
+            FormSwitchDisplay(True)
             FormToTop()
         End If
 
