@@ -82,11 +82,14 @@ Friend Class ElementData
     '** top modelinfo is set 
     '** assembly levels are not parsed
     Friend Sub SetTopDocument(ByVal SEAppl As SolidEdgeFramework_VALRETIA.Application, ByVal SEMainVersion As Integer, ByVal MMode As ModelInfoFactory.EManagedMode)
-        ' Each call starts a new dictionary. The type flags are only set here, never cleared,
-        ' so a flag set by an earlier call stays set.
+        ' Each call starts a new dictionary. The type flags are cleared here and then set
+        ' for the current document only.
         ElementDict = New Dictionary(Of String, BaseModelInfo)
         _TopDocument = TryCast(SEAppl.ActiveDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
         _IsInplaceActivated = False
+        _IsAssembly = False
+        _IsPart = False
+        _IsSheetmetal = False
         MInfoFactory.SEMainVersion = SEMainVersion
         MInfoFactory.MgmMode = MMode
         MInfoFactory.SetL10NStrings(StandardElementDisplayName, SEStatusNames)
