@@ -15,8 +15,8 @@ Friend Module OptionsExtensions
     ''' </summary>
     Public Function HexStringToByteArray(ByVal s As String) As Byte()
         Dim buffer(0) As Byte ' should be long enough
-        ' Empty input returns the one-element buffer declared above, which holds a single 0.
-        If s.Length = 0 Then Return buffer ' empty
+        ' Empty input returns an empty array, matching what ToHexString writes for no bytes.
+        If s.Length = 0 Then Return New Byte() {} ' empty
         ' n bytes need 3n - 1 characters: two digits per byte and one dash between each pair
         ' of bytes.
         If ((s.Length + 1) Mod 3) <> 0 Then Throw New System.FormatException() ' invalid number of characters
