@@ -518,7 +518,7 @@ End Class
 ''' <summary>
 ''' Profile class for private tool information
 ''' </summary>
-Friend Class ToolPrivateOptions
+Public Class ToolPrivateOptions
     ''' <summary>
     ''' The default ListColWidth holds a single 0, so the list length need not match
     ''' ListColumnCount.
