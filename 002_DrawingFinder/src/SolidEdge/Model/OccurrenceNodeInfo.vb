@@ -108,6 +108,7 @@ Friend Class OccurrenceNodeInfo
                     Me._QuantityCount = 0
 
                     Try
+                        Me._QuantityNonGraphic = True
                         If OccElement.HasNonGraphicQuantity Then
                             Me._QuantityValue = ThisSubOcc.ThisAsOccurrence.NongraphicQuantity
                             Me._QuantityDescription = ThisSubOcc.ThisAsOccurrence.NongraphicDescription
