@@ -391,7 +391,9 @@ Friend Class SEAssemblyParser
     End If
 
     If SubOccs IsNot Nothing Then
-      Return TraverseSubOccurrenceList(SubOccs, Level, ParentInfo, ParentDoc)
+      Dim ListRes = TraverseSubOccurrenceList(SubOccs, Level, ParentInfo, ParentDoc)
+      ReleaseCOM(SubOccs)
+      Return ListRes
     Else
       Return EAsmParserDelegateResult.AbortParse
     End If
@@ -413,7 +415,9 @@ Friend Class SEAssemblyParser
     End If
 
     If SubOccs IsNot Nothing Then
-      Return TraverseSubOccurrenceList(SubOccs, Level, ParentInfo, ParentDoc)
+      Dim ListRes = TraverseSubOccurrenceList(SubOccs, Level, ParentInfo, ParentDoc)
+      ReleaseCOM(SubOccs)
+      Return ListRes
     Else
       Return EAsmParserDelegateResult.AbortParse
     End If
@@ -522,9 +526,9 @@ Friend Class SEAssemblyParser
 
     If Not _DocumentInfoDict.ContainsKey(FileName) Then
       MyDoc = New OccurrenceDocumentInfo(ThisOcc, Level)
-      ' Invalid documents are not stored, so a later occurrence of the same file builds a new info
-      ' again.
-      If MyDoc.IsValid Then _DocumentInfoDict.Add(FileName, MyDoc)
+      ' Invalid or excluded documents are not stored, so a later occurrence of the same file builds
+      ' a new info again.
+      If MyDoc.IsValid And Process Then _DocumentInfoDict.Add(FileName, MyDoc)
     Else
       MyDoc = _DocumentInfoDict(FileName)
     End If
@@ -546,7 +550,7 @@ Friend Class SEAssemblyParser
 
     If Not _DocumentInfoDict.ContainsKey(FileName) Then
       MyDoc = New OccurrenceDocumentInfo(ThisSubOcc, Level)
-      If MyDoc.IsValid Then _DocumentInfoDict.Add(FileName, MyDoc)
+      If MyDoc.IsValid And Process Then _DocumentInfoDict.Add(FileName, MyDoc)
     Else
       MyDoc = _DocumentInfoDict(FileName)
     End If
