@@ -208,11 +208,8 @@ Friend Class TeamcenterModelInfo
 
           'Get TC access Information
           Dim Access = SEECObject.IsTeamCenterFileCheckedOut(.FullFileName)
-          If Access = 1 Then
-            .IsCheckedOut = True
-          ElseIf Access = 2 Then
-            .IsCheckedOutOther = True
-          End If
+          .IsCheckedOut = (Access = 1)
+          .IsCheckedOutOther = (Access = 2)
         Else
           ' Offline, both checkout flags are overwritten from the ixf file, so stale True values
           ' are cleared.
