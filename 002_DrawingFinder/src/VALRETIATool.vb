@@ -251,7 +251,9 @@ Public Class VALRETIATool
 
         _Nls = Nothing
         ' Releases the event source so the host object can go away.
-        ToolBase.ReleaseCOM(_EdgeAppEvents)
+        Dim appEvents As SolidEdgeFramework_VALRETIA.ISEApplicationEvents_Event = _EdgeAppEvents
+        _EdgeAppEvents = Nothing
+        ToolBase.ReleaseCOM(appEvents)
         _SEApplication = Nothing
         _ToolCommands = Nothing
         _IsInitialized = False
@@ -351,11 +353,15 @@ Public Class VALRETIATool
 
         Dim serveronly As Boolean = False
         _TCConnection = SE_Teamcenter.GetTCState(_SEApplication)
-        _SEApplication.Get_Set_UseBiDM_SEOption(True, serveronly)
+        Try
+            _SEApplication.Get_Set_UseBiDM_SEOption(True, serveronly)
+        Catch ex As Exception
+            'nothing to do
+        End Try
 
 
         _ManagedMode = GetManagedMode(_TCConnection, serveronly)
-        _UnlockMessage = ToolHelper.GetConnectMessage(_ManagedMode, _TCConnection, _Nls)
+        If _Nls IsNot Nothing Then _UnlockMessage = ToolHelper.GetConnectMessage(_ManagedMode, _TCConnection, _Nls)
 
         Return 1 'don't know what is all about here
     End Function
@@ -496,20 +502,26 @@ Public Class VALRETIATool
 
         ' Only commands marked in BeforeCommandRun trigger reopening.
         If ToolBase.ToolPostActionInfo.IsPostActionsNeeded(theCommandID) Then
-            If SEApplication IsNot Nothing Then
-                _Documents = SEApplication.Documents
-                ' Alerts are turned off while drafts are opened so host dialogs do not interrupt
-                ' the loop. They are turned back on afterwards.
-                SEApplication.DisplayAlerts = False
-                For Each s As String In ToolBase.ToolPostActionInfo.DraftsToOpen
-                    _Documents.Open(s)
-                Next
-                ToolBase.ReleaseCOM(_Documents)
-                SEApplication.DisplayAlerts = True
-            End If
-            ' Cleared even without an application, so the same drafts are not reopened after a
-            ' later command.
-            ToolBase.ToolPostActionInfo.ClearActions()
+            Try
+                If SEApplication IsNot Nothing Then
+                    _Documents = SEApplication.Documents
+                    ' Alerts are turned off while drafts are opened so host dialogs do not interrupt
+                    ' the loop. They are turned back on afterwards.
+                    SEApplication.DisplayAlerts = False
+                    Try
+                        For Each s As String In ToolBase.ToolPostActionInfo.DraftsToOpen
+                            _Documents.Open(s)
+                        Next
+                    Finally
+                        ToolBase.ReleaseCOM(_Documents)
+                        SEApplication.DisplayAlerts = True
+                    End Try
+                End If
+            Finally
+                ' Cleared even without an application, so the same drafts are not reopened after a
+                ' later command.
+                ToolBase.ToolPostActionInfo.ClearActions()
+            End Try
         End If
 
     End Sub
