@@ -297,7 +297,7 @@ Module Bibliothek_2d
             End If
         Else
             If (Xq - x >= 0 And x - Xr >= 0) Then
-                V2ParameterOfPointOnLineFromPointToPoint = (Xr - x) / delta
+                V2ParameterOfPointOnLineFromPointToPoint = (x - Xq) / delta
             ElseIf Xr - x < 0 Then
                 V2ParameterOfPointOnLineFromPointToPoint = -1
             Else
