@@ -95,7 +95,7 @@ Module RndTan
                         ' Picking the same element twice is rejected; only the second pick is
                         ' released, so the command stays at the second step.
                         If SE_Draw.sLineName1 = SE_Draw.sLineName2 Then
-                            MsgBox(gCmdNLS.GetNLString("Cmd1.MsgDifferentLines", lMessage), MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.SystemModal, gsLocalToolName)
+                            MsgBox(gCmdNLS.GetNLString("Cmd1.MsgDifferentLines", lMessage), MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, gsLocalToolName)
                             SE_Draw.ReleaseSELine2()
                             Exit Sub
                         End If
