@@ -318,12 +318,15 @@ Public Class VALRETIATool
         Erase m_CommandGroups
         Erase m_CommandIcons
         Erase m_CommandStyles
-        For i As Integer = 0 To m_Environments.Length - 1
-            m_Environments(i).CommandIdxs = Nothing 'Collection
-        Next i
+        If m_Environments IsNot Nothing Then
+            For i As Integer = 0 To m_Environments.Length - 1
+                m_Environments(i).CommandIdxs = Nothing 'Collection
+            Next i
+        End If
         Erase m_Environments
         m_Nls = Nothing
         m_SEApplication = Nothing
+        TerminateTool = True
     End Function
 
     'Return the total number of commands in this tool
