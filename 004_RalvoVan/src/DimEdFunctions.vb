@@ -117,6 +117,7 @@ Module DimEdFunctions
 
 #Region "API"
     Private Declare Function GetDC Lib "user32" (ByVal hwnd As Integer) As Integer
+    Private Declare Function ReleaseDC Lib "user32" (ByVal hwnd As Integer, ByVal hdc As Integer) As Integer
     Private Declare Function GetDeviceCaps Lib "gdi32" (ByVal hdc As Integer, ByVal nIndex As Integer) As Integer
 #End Region
 
@@ -168,6 +169,7 @@ Module DimEdFunctions
 
         screenDC = GetDC(0)
         ppi = GetDeviceCaps(screenDC, LOGPIXELSX)
+        ReleaseDC(0, screenDC)
         Return ppi
     End Function
 
@@ -461,6 +463,7 @@ Module DimEdFunctions
                         .TerminatorPosition = False
                         displayData = .GetDisplayData()
                         If displayData.GetTerminatorCount < 2 Then
+                            .TerminatorPosition = locallocalTermPosition
                             Exit Select
                         End If
                         displayData.GetTerminatorAtIndex(0, terminatorType, terminatorFlag, x1, y1, z1, termValue1, termValue2, termValue3, termValue4, termValue5, termValue6, termValue7)
