@@ -7,7 +7,7 @@ Imports System.IO
 ''' DisplayName plays no part, so renaming ButtonInRow or DimCountNumber makes stored values load as
 ''' defaults.
 ''' </summary>
-Friend Class ToolPrivateProperties
+Public Class ToolPrivateProperties
 
     ''' <summary>
     ''' Enum values are written by member name, so renaming a member makes saved settings fail to
