@@ -371,7 +371,7 @@ Public Class VALRETIATool
     ' Es werden alle geladenen Files und alle Objekte zerstört
     ' 
     Public Function TerminateTool() As Boolean Implements IPBUTool.TerminateTool
-        ' RV is returned unchanged.
+        ' RV is set to True once cleanup has finished.
         Dim RV As Boolean
         Dim Nummer As Integer
 
@@ -387,9 +387,11 @@ Public Class VALRETIATool
         m_CommandStyles = Nothing
         ' The collections are cleared before the array itself is dropped. After this,
         ' GetCommandCount returns 0.
-        For Nummer = 0 To m_Environments.Length - 1
-            m_Environments(Nummer).CommandIdxs = Nothing
-        Next
+        If m_Environments IsNot Nothing Then
+            For Nummer = 0 To m_Environments.Length - 1
+                m_Environments(Nummer).CommandIdxs = Nothing
+            Next
+        End If
         m_Environments = Nothing
 
         ' InitializeToolEx creates a new NLS object when this is Nothing.
@@ -401,6 +403,7 @@ Public Class VALRETIATool
         ' Only the reference is dropped; a later StartCommand creates a new handler.
         m_MyCommand = Nothing
 
+        RV = True
         Return RV
     End Function
 
@@ -533,9 +536,9 @@ Public Class VALRETIATool
     Private Function CheckSEVersion(ByVal Application As SolidEdgeFramework_VALRETIA.Application, ByVal TestVersion As Integer) As Boolean
 
         Dim V0 As Integer
-        Dim RV As Boolean = False
+        Dim RV As Boolean = True
 
-        ' A TestVersion of 0 skips the check and returns False.
+        ' A TestVersion of 0 skips the check and returns True.
         If TestVersion <> 0 Then
 
             If Application Is Nothing Then
