@@ -701,6 +701,7 @@ Public NotInheritable Partial Class SEProperties
 				Exit Function
 			End If
 			ReleaseCOM(SEProps)
+			SEProps = Nothing
 		Next
 		ReleaseCOM(SEProps)
 		GetPropCollByID = Nothing
