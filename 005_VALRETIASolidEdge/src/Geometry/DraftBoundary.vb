@@ -51,6 +51,7 @@ Namespace Geometry
                 End If
 
                 ReleaseCOM(workLines)
+                ReleaseCOM(workLineStrings)
 
                 If bResult = False Then
                     'use first the groups
@@ -155,6 +156,9 @@ Namespace Geometry
                 End If
 
             End If 'Background Visible
+
+            ReleaseCOM(thisBackground)
+            ReleaseCOM(thisSetup)
 
             Return bResult
         End Function
@@ -334,6 +338,8 @@ Namespace Geometry
                             actLinestrings = actGroup.LineStrings2d
 
                             aFrame = GetDrawingFrameFromLines(actLines, actLinestrings, width, height)
+                            ReleaseCOM(actLines)
+                            ReleaseCOM(actLinestrings)
 
                             If aFrame IsNot Nothing Then
                                 ' The index lets GetTitleRectFromGroups skip this group later.
@@ -342,11 +348,11 @@ Namespace Geometry
                                 aFrame.GroupIndex = j
                                 Exit For
                             End If
-                            ReleaseCOM(actLines)
                         End If
 
 
                         ReleaseCOM(actGroup)
+                        actGroup = Nothing
                     Next
                     ReleaseCOM(actGroup)
 
@@ -379,10 +385,14 @@ Namespace Geometry
                         ' Blocks smaller than 80 % of the sheet in either direction are skipped
                         ' before their block view is read.
                         If (x1.Width >= width * LENGTH_BORDER_THRESHOLD) And (x1.Height >= height * LENGTH_BORDER_THRESHOLD) Then
-                            actLines = actBlock.BlockView.Lines2d
-                            actLinestrings = actBlock.BlockView.LineStrings2d
+                            Dim actView As BlockView = actBlock.BlockView
+                            actLines = actView.Lines2d
+                            actLinestrings = actView.LineStrings2d
 
                             aFrame = GetDrawingFrameFromLines(actLines, actLinestrings, width, height)
+                            ReleaseCOM(actLines)
+                            ReleaseCOM(actLinestrings)
+                            ReleaseCOM(actView)
 
                             If aFrame IsNot Nothing Then
                                 ' The index lets GetTitleRectFromBlockOccs skip this block later.
@@ -391,10 +401,10 @@ Namespace Geometry
                                 aFrame.BlockOccIndex = j
                                 Exit For
                             End If
-                            ReleaseCOM(actLines)
                         End If
 
                         ReleaseCOM(actBlock)
+                        actBlock = Nothing
                     Next
                     ReleaseCOM(actBlock)
 
@@ -498,6 +508,7 @@ Namespace Geometry
                         End If
                     End If
                     ReleaseCOM(actBallon)
+                    actBallon = Nothing
                 Next
 
             End If
@@ -527,6 +538,7 @@ Namespace Geometry
                         End If
                     End If
                     ReleaseCOM(actLine)
+                    actLine = Nothing
                 Next
 
             End If
@@ -592,6 +604,7 @@ Namespace Geometry
                             End If
 
                             ReleaseCOM(workBlock)
+                            workBlock = Nothing
                         End If
                     Next
                     ReleaseCOM(workBlock)
@@ -662,6 +675,7 @@ Namespace Geometry
                             End If
 
                             ReleaseCOM(workGroup)
+                            workGroup = Nothing
                         End If
                     Next
                     ReleaseCOM(workGroup)
