@@ -85,6 +85,7 @@ Namespace Model
                             For Each objAttr In objAttrSet
                                 colAttrNames.Add(objAttr.Name)
                                 ReleaseCOM(objAttr)
+                                objAttr = Nothing
                             Next
                             Exit For
                         Else
@@ -121,9 +122,11 @@ Namespace Model
                                     Result = True
                                     AttrType = objAttr.Type
                                     ReleaseCOM(objAttr)
+                                    objAttr = Nothing
                                     Exit For
                                 Else
                                     ReleaseCOM(objAttr)
+                                    objAttr = Nothing
                                 End If
                             Next
                             Exit For
@@ -162,9 +165,11 @@ Namespace Model
                                     ' this reads both string and double attributes.
                                     Result = objAttr.Value.ToString()
                                     ReleaseCOM(objAttr)
+                                    objAttr = Nothing
                                     Exit For
                                 Else
                                     ReleaseCOM(objAttr)
+                                    objAttr = Nothing
                                 End If
                             Next
                             Exit For
@@ -203,9 +208,11 @@ Namespace Model
                                 If objAttr.Name = AttrName And objAttr.Type = 5 Then
                                     Result = objAttr.Value
                                     ReleaseCOM(objAttr)
+                                    objAttr = Nothing
                                     Exit For
                                 Else
                                     ReleaseCOM(objAttr)
+                                    objAttr = Nothing
                                 End If
                             Next
                             Exit For
@@ -245,9 +252,11 @@ Namespace Model
                                 schonVorhanden = True
                                 objAttr.Value = Value
                                 ReleaseCOM(objAttr)
+                                objAttr = Nothing
                                 Exit For
                             Else
                                 ReleaseCOM(objAttr)
+                                objAttr = Nothing
                             End If
                         Next
                         If schonVorhanden Then
@@ -257,6 +266,7 @@ Namespace Model
                         objAttr = objAttrSet.Add(AttrName, CType(64, AttributeTypeConstants))
                         objAttr.Value = Value
                         ReleaseCOM(objAttr)
+                        objAttr = Nothing
                         Exit For
                     Else
                         ReleaseCOM(objAttrSet)
@@ -290,9 +300,11 @@ Namespace Model
                                 schonVorhanden = True
                                 objAttr.Value = Value
                                 ReleaseCOM(objAttr)
+                                objAttr = Nothing
                                 Exit For
                             Else
                                 ReleaseCOM(objAttr)
+                                objAttr = Nothing
                             End If
                         Next
                         If schonVorhanden Then
@@ -303,6 +315,7 @@ Namespace Model
                         objAttr = objAttrSet.Add(AttrName, CType(5, AttributeTypeConstants))
                         objAttr.Value = Value
                         ReleaseCOM(objAttr)
+                        objAttr = Nothing
                         Exit For
                     Else
                         ReleaseCOM(objAttrSet)
@@ -351,10 +364,12 @@ Namespace Model
                                 ' follows right after. This way the collection is never enumerated
                                 ' further once it has been changed.
                                 ReleaseCOM(objAttr)
+                                objAttr = Nothing
                                 objAttrSet.Remove(AttrName)
                                 Exit For
                             Else
                                 ReleaseCOM(objAttr)
+                                objAttr = Nothing
                             End If
                         Next
                         Exit For
