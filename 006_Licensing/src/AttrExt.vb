@@ -13,7 +13,7 @@ Module AttrExt
         ' propertyName must name a property of typeOfObject. A property without a
         ' ReadOnlyAttribute is left unchanged.
         Dim propAtt = TryCast(System.ComponentModel.TypeDescriptor.GetProperties(typeOfObject).Item(propertyName).Attributes(GetType(System.ComponentModel.ReadOnlyAttribute)), System.ComponentModel.ReadOnlyAttribute)
-        If propAtt IsNot Nothing Then
+        If propAtt IsNot Nothing AndAlso Not Object.ReferenceEquals(propAtt, System.ComponentModel.ReadOnlyAttribute.Default) Then
             ' If the private field is absent at runtime, nothing is changed.
             Dim isReadOnlyField = propAtt.GetType().GetField("isReadOnly", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
             If isReadOnlyField IsNot Nothing Then
