@@ -254,10 +254,10 @@ Friend NotInheritable Class Preferences
 
                     TabControl1.TabPages.Add(curInfo.ToolGlobalPrefNames(i))
 
-                    TabControl1.TabPages(i).Controls.Add(New PropertyGrid)
+                    TabControl1.TabPages(TabControl1.TabPages.Count - 1).Controls.Add(New PropertyGrid)
 
                     ' The grid added above is the tab's only control.
-                    With CType(TabControl1.TabPages(i).Controls(0), PropertyGrid)
+                    With CType(TabControl1.TabPages(TabControl1.TabPages.Count - 1).Controls(0), PropertyGrid)
                         .Dock = DockStyle.Fill
                         .HelpBackColor = Color.LightBlue
                         .SelectedObject = obj
