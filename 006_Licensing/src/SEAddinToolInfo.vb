@@ -546,7 +546,7 @@ Friend Class SEAddinToolInfo
     ''' Generation 0 has no status-bar text, so the tooltip repeats the caption. Returns False when
     ''' _Tool does not implement the current generation's interface, or the generation is -1.
     ''' </summary>
-    Friend Function GetCurrentToolTexts(ByVal c As Short, ByRef Caption As String, ByRef ToolTip As String, ByRef Description As String, ByVal ImageFile As String) As Boolean
+    Friend Function GetCurrentToolTexts(ByVal c As Short, ByRef Caption As String, ByRef ToolTip As String, ByRef Description As String, ByRef ImageFile As String) As Boolean
         Caption = ""
         ToolTip = ""
         Description = ""
@@ -612,9 +612,9 @@ Friend Class SEAddinToolInfo
             Try
                 CommandText = Tl.GetCommandText(c)
             Catch ex As Exception
-                CommandName = "?"
+                CommandText = "?"
             End Try
-            CommandText = CStr(IIf(CommandName Is Nothing, "?", CommandText))
+            CommandText = CStr(IIf(CommandText Is Nothing, "?", CommandText))
             _Commands.Add(CommandText)
 
             Try
