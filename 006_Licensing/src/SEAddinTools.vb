@@ -528,7 +528,7 @@ Friend Class SEAddinTools
                         End If
                     End If
                 End If
-                If CommandName = "" Then
+                If CommandName = "" Or ToolHelp = "" Then
                     ReturnURL = ToolHelp
                 Else
                     ' Release-info fallback: a page named ToolName plus CommandName is preferred,
@@ -555,7 +555,7 @@ Friend Class SEAddinTools
                     ToolHelp = HelpURLToolsDefault & "/" & ToolName & "_" & ToolVersion.ToString & "/index.html"
                     If Not InternetHelper.URLExists(ToolHelp) Then
                         'Fallback other version
-                        ToolHelp = HelpURLRelease & "/" & ToolName & "/index.html"
+                        ToolHelp = HelpURLToolsDefault & "/" & ToolName & "/index.html"
                         If Not InternetHelper.URLExists(ToolHelp) Then
                             'Fallback release helpfile
                             Fallback_Version = True
@@ -588,7 +588,8 @@ Friend Class SEAddinTools
             End If
         Else
             'help for specific file
-            ReturnURL = ToolHelp
+            StartURL = ToolHelpFile
+            ReturnURL = ToolHelpFile
         End If
         Return ReturnURL
     End Function
@@ -980,6 +981,7 @@ Friend Class SEAddinTools
         Dim GlobPrefPath As String = ""
         Dim RegPath As String = SEAddinToolInfo.ToolsRegistryPath(False, SEMainVersion)
         _GlobalPathExists = False
+        _GlobalPathFallbackToDefault = False
         _GlobalPrefPathSaved = ""
         Try
             ' A missing value returns DefaultPath itself, which then runs through the checks in
@@ -1005,8 +1007,9 @@ Friend Class SEAddinTools
                 End If
                 If Not IO.Directory.Exists(GlobPrefPath) Then
                     If _GlobalPathOnNetwork And IO.Directory.Exists(_GlobalOfflinePath) Then
+                        Dim OfflinePath As String = _GlobalOfflinePath
                         ManageOnlineStatus(False, GlobPrefPath)
-                        GlobPrefPath = _GlobalOfflinePath
+                        GlobPrefPath = OfflinePath
                         _GlobalIsOffline = True
                         _GlobalPathExists = True
                     Else
@@ -1125,9 +1128,10 @@ Friend Class SEAddinTools
                 Catch ex As Exception
                     _GlobalOfflinePath = ""
                     _OfflineHours = 0
+                    SyncDate = Now
                 Finally
-                    ' Runs even when the date could not be parsed; SyncDate then holds its default
-                    ' value.
+                    ' Runs even when the date could not be parsed; SyncDate then holds the current
+                    ' time.
                     Dim ElapsedTime As System.TimeSpan
                     Try
                         Registry.SetValue(RegPath, REG_VAL_GLOB_OFFLINE, Not (Online))
