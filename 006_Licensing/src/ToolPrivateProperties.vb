@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Xml.Serialization
 
 
-Friend Class ToolPrivateProperties
+Public Class ToolPrivateProperties
     ''' <summary>
     ''' These defaults apply whenever no saved text exists or an element is absent from it.
     ''' </summary>
@@ -13,8 +13,8 @@ Friend Class ToolPrivateProperties
     '-------------------------------------------------------
     Private _LastUsedLicPath As String = ""
     '-------------------------------------------------------
-    Private _MainFormTop As Integer = FORM_DEF_X
-    Private _MainFormLeft As Integer = FORM_DEF_Y
+    Private _MainFormTop As Integer = FORM_DEF_Y
+    Private _MainFormLeft As Integer = FORM_DEF_X
     Private _MainFormWidth As Integer = FORM_DEF_WIDTH
     Private _MainFormHeight As Integer = FORM_DEF_HEIGHT
     '-------------------------------------------------------
