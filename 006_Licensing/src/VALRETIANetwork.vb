@@ -62,6 +62,9 @@ Friend Class VALRETIANetwork
                     ' Drops the last character left after trimming the 160-character buffer the
                     ' call wrote into.
                     root = root.Remove(root.Length - 1, 1)
+                Else
+                    'lookup failed, so keep the drive root with its separator
+                    root = d.Root.FullName
                 End If
                 Catch ex As Exception
                 End Try
