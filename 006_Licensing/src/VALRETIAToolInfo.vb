@@ -151,12 +151,12 @@ Friend Class InternetHelper
     Private Shared Function GetNewerVersion(ByVal CurrentVersion As Version, ByVal NewVersion As String) As Version
         Dim oNewVersion As Version = Nothing
         Version.TryParse(NewVersion, oNewVersion)
-        ' An equal version counts as well, so a file listing exactly the installed version still
-        ' reports an update.
-        If oNewVersion IsNot Nothing AndAlso CurrentVersion.CompareTo(oNewVersion) <= 0 Then
+        ' Only a strictly newer version counts, so a file listing exactly the installed version
+        ' reports no update.
+        If oNewVersion IsNot Nothing AndAlso CurrentVersion.CompareTo(oNewVersion) < 0 Then
             Return oNewVersion
         Else
-            ' An empty Version is 0.0, so callers treat Major = 0 as "not parseable or older".
+            ' An empty Version is 0.0, so callers treat Major = 0 as "not parseable or not newer".
             Return New Version
         End If
     End Function
