@@ -60,14 +60,14 @@ Friend NotInheritable Class WindowsForms
         If Top < minTop Then
             Top = minTop
             CorrectWindowPositions = True
-        ElseIf Top >= maxBottom - 50 Then
+        ElseIf Top > maxBottom - 50 Then
             Top = maxBottom - 50
             CorrectWindowPositions = True
         End If
         If Left < minLeft Then
             Left = minLeft
             CorrectWindowPositions = True
-        ElseIf Left >= maxRight - 50 Then
+        ElseIf Left > maxRight - 50 Then
             Left = maxRight - 50
             CorrectWindowPositions = True
         End If
