@@ -82,6 +82,7 @@ Friend Class FileWriter
       My.Computer.FileSystem.WriteAllText(DataFileName, OutText & _LineEnd, Append, FileEncoding)
 
     Catch ex As Exception
+      Throw
     End Try
 
   End Sub

@@ -40,7 +40,7 @@ Friend Class TargetFile
     If Not IO.Directory.Exists(IO.Path.GetDirectoryName(_targetname)) Then
       _LastFileError = System.String.Format("Directory {0} does not exist", _
                                           IO.Path.GetDirectoryName(_targetname))
-      Return
+      Throw New IO.DirectoryNotFoundException(_LastFileError)
     End If
 
     'write to file

@@ -116,6 +116,22 @@ Public Class ExpERPTests
     End Sub
 
     <Fact>
+    Public Sub SuccessfulExportReturnsTrue()
+        Dim doc = CType(_App.Open(Path.Combine(DataDir, "bracket.par")), SolidEdgePart_VALRETIA.PartDocument)
+        Dim parser As New SEModelParser(ShippedOptions())
+        parser.TopElement = New SETransferElement(New OccElementInfo(doc), parser.TConfig, parser.FormatProvider)
+        Assert.True(New TransferHandler().DoTransfer(parser, Output(ITransferOutputOptions.eOutputMode.OutputIndividual), New OutputFormatter()))
+    End Sub
+
+    <Fact>
+    Public Sub NodeFileThatCannotBeWrittenStopsTheExport()
+        Directory.CreateDirectory(Path.Combine(_Target, "Nodes_P-100.temp"))
+        Dim o = Output(ITransferOutputOptions.eOutputMode.OutputIndividual)
+        o.NodeFilePattern = "Nodes_{0}.erp"
+        Assert.ThrowsAny(Of Exception)(Function() Transfer("bracket.par", o))
+    End Sub
+
+    <Fact>
     Public Sub PartWithoutIdentifierGivesTheWarningAndNoFile()
         Dim handler = Transfer("noid.par", Output(ITransferOutputOptions.eOutputMode.OutputIndividual))
         Assert.Contains("noid.par has no unique ID", handler.ErrorText)
