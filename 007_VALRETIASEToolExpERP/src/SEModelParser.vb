@@ -260,7 +260,7 @@ Public Class SEModelParser
             End If
 
             'If the top element is a assembly then read all child occurrences
-            If _TopElement.ModelType = SETransferElement.eSEModelType.Assembly Then
+            If _TopElement IsNot Nothing AndAlso _TopElement.ModelType = SETransferElement.eSEModelType.Assembly Then
                 _AsmParser = New SEAsmTree
                 ' The Version constructor throws if the application version string cannot be
                 ' parsed.
@@ -345,7 +345,9 @@ Public Class SEModelParser
             End If
 
         Catch ex As Exception
-
+            logger.Error(ex)
+            Me.ErrText = ex.Message
+            errFound = True
         End Try
 
         Return Not errFound
@@ -421,7 +423,7 @@ Public Class SEModelParser
         sbTargetValues = New Text.StringBuilder
         sbTargetValues.AppendLine()
         For rowCnt As Integer = 0 To FieldValues.Count - 1
-            For cnt As Integer = 0 To _TrOptions.StructureFields.Count - 1
+            For cnt As Integer = 0 To Math.Min(_TrOptions.StructureFields.Count, FieldValues(rowCnt).Count) - 1
                 sbTargetValues.AppendFormat("{0}='{1}'-->'{2}', ", _TrOptions.StructureFields(cnt).Name, FieldValues(rowCnt)(cnt).InValue, FieldValues(rowCnt)(cnt).OutValue)
             Next
             sbTargetValues.AppendLine()
@@ -522,7 +524,10 @@ Public Class SEModelParser
                 FieldValues.Add(fieldValue)
             Next
         Catch ex As Exception
-
+            logger.Error(ex)
+            If Me.ErrText = "" Then
+                Me.ErrText = ex.Message
+            End If
         End Try
 
     End Sub
@@ -576,6 +581,7 @@ Public Class SEModelParser
     End Sub
 
     Private Sub AddToErrorText(ByVal TrElement As SETransferElement, ByVal MaxLines As Integer, ByRef MessageText As String, ByRef CurrentLine As Integer, ByRef ErrorFound As Boolean)
+        Dim startLine As Integer = CurrentLine
         'Error has Priority     
         If Not String.IsNullOrEmpty(TrElement.ErrorText) Then
             If CurrentLine < MaxLines Then
@@ -592,10 +598,10 @@ Public Class SEModelParser
             CurrentLine += 1
         End If
 
-        ' The "..." is added only when the count lands exactly on MaxLines. With 12
+        ' The "..." is added once, by the call in which the count first passes MaxLines. With 12
         ' single-text elements and MaxLines 10, ten lines are shown, "..." follows the tenth,
         ' and the rest are counted but dropped.
-        If CurrentLine = MaxLines Then
+        If startLine <= MaxLines AndAlso CurrentLine > MaxLines Then
             MessageText = MessageText + vbNewLine & "..."
         End If
     End Sub
