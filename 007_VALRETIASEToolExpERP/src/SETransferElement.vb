@@ -311,7 +311,7 @@ Public Class SETransferElement
         FieldData = New ITransferOptions.TransferFieldData
 
         ' The first ID field supplies ID and the optional second one supplies Rev. Without a
-        ' second field Rev is empty. FieldData is reused for both reads.
+        ' second field Rev is empty. Each read uses its own FieldData.
         If TrOptions.IDFields.Count > 0 Then
             GetElementValue(TrOptions.IDFields.Item(0), FormatProvider, FieldData)
             ID = FieldData.OutValue
@@ -320,6 +320,7 @@ Public Class SETransferElement
         End If
 
         If TrOptions.IDFields.Count > 1 Then
+            FieldData = New ITransferOptions.TransferFieldData
             GetElementValue(TrOptions.IDFields.Item(1), FormatProvider, FieldData)
             Rev = FieldData.OutValue
         Else
@@ -343,6 +344,7 @@ Public Class SETransferElement
             logger.Warn("Unknown field in CPROP: " & Field.SourceNameString)
             FieldData.InValue = ""
             FieldData.OutValue = Field.SourceDefault
+            Exit Sub
         End Try
         FormatValue(FieldData, Field, FormatProvider)
     End Sub
@@ -368,6 +370,7 @@ Public Class SETransferElement
                         MatTable.GetCurrentGageName(_ModelDoc, GageName)
                         FieldData.InValue = GageName
                     Catch ex As Exception
+                    Finally
                         ToolBase.ReleaseCOM(MatTable)
                     End Try
                 End If
