@@ -111,9 +111,7 @@ Partial Class ToolComand_ExportERP
         OutputOptions.FullOutFileName = GetERPFileName(Idx, CmdText, CmdParList, VarVals)
 
         Transfer = New VALRETIA.SETool.ExpERP.TransferHandler()
-        Transfer.DoTransfer(Parser, OutputOptions, Formatter)
-
-        Return True
+        Return Transfer.DoTransfer(Parser, OutputOptions, Formatter)
     End Function
 
     ''' <summary>
