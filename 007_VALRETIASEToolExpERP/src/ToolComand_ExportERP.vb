@@ -102,7 +102,7 @@ Partial Class ToolComand_ExportERP
 
    End Sub
    ''' <summary>
-   ''' Only the first drawing view of the active sheet is used. Any other error is swallowed without
+   ''' Only the first drawing view of the active sheet is used. Any other error is shown in
    ''' a message; the COM references are released afterwards in reverse order of acquisition, also
    ''' after an error.
    ''' </summary>
@@ -130,6 +130,7 @@ Partial Class ToolComand_ExportERP
             MsgBox(MyNls.GetNLString("Parse.ErrNoViewInDraft", 0), MsgBoxStyle.Exclamation, MyNls.GetNLString("VALRETIATool.ToolName", 0))
          End If
       Catch ex As Exception
+         MsgBox(ex.Message, MsgBoxStyle.Exclamation, MyNls.GetNLString("VALRETIATool.ToolName", 0))
       End Try
       ReleaseCOM(MdlLink)
       ReleaseCOM(DV)
