@@ -230,6 +230,8 @@ Public Class OutputFormatter
 
         'rename the temp files
         _outFiles.RenameAllFiles()
+        ErrText = _outFiles.LastFileError
+        Return ErrText = ""
     End Function
 
     Private Function GenerateOutputFileNames(OOptions As ITransferOutputOptions, InParser As ITransferInputParser) As FileOutput

@@ -32,7 +32,7 @@ Public Class TransferHandler
 
 
     ''' <summary>
-    ''' Returns True only when node and BOM writing both succeed. Every other path leaves the
+    ''' Returns True only when node and BOM writing and finalizing all succeed. Every other path leaves the
     ''' default False and reports the reason in ErrorText, the log or a message box.
     ''' </summary>
     Public Function DoTransfer(ByVal Parser As Framework.Interfaces.ITransferInputParser,
@@ -103,8 +103,11 @@ Public Class TransferHandler
 
                     If NodesOK And ResultOK Then
 
-                        DoTransfer = _OutFomatter.FinalizeOuput()
-                        DoTransfer = True
+                        If _OutFomatter.FinalizeOuput() Then
+                            DoTransfer = True
+                        Else
+                            ErrorText = _OutFomatter.ErrText
+                        End If
                         Exit Function
 
                     End If
