@@ -220,9 +220,13 @@ Public Class TransferOptions
                 If str.Contains("=") Then
                     translatestring = str.Split("="c)
                     If translatestring.Length = 2 Then
-                        ' A key that appears twice in TargetFormat makes Dictionary.Add throw
-                        ' ArgumentException instead of returning a message.
-                        transferField.Translator.Add(translatestring(0), translatestring(1))
+                        ' A key that appears twice in TargetFormat is reported, and its first
+                        ' value is kept.
+                        If transferField.Translator.ContainsKey(translatestring(0)) Then
+                            ErrorMessage = String.Format("No valid translate string {0}", str)
+                        Else
+                            transferField.Translator.Add(translatestring(0), translatestring(1))
+                        End If
                     Else
                         ErrorMessage = String.Format("No valid translate string {0}", str)
                     End If
