@@ -192,14 +192,17 @@ Public Class VALRETIATool
     End Function
 
     Public Function GetCommandText(ByVal i As Short) As String Implements IPBUTool.GetCommandText
+        If _Commands Is Nothing Then Return ""
         Return _Commands.CommandInfos(i).CommandText
     End Function
 
     Public Function GetCommandDescription(ByVal i As Short) As String Implements IPBUTool.GetCommandDescription
+        If _Commands Is Nothing Then Return ""
         Return _Commands.CommandInfos(i).CommandToolTip
     End Function
 
     Public Function GetCommandStatusBar(ByVal i As Short) As String Implements IPBUTool.GetCommandStatusBar
+        If _Commands Is Nothing Then Return _InitErrorText
         If _InitErrorText = "" Then
             Return _Commands.CommandInfos(i).CommandStatusText
         Else
@@ -209,14 +212,17 @@ Public Class VALRETIATool
     End Function
 
     Public Function GetCommandGroup(ByVal i As Short) As String Implements IPBUTool.GetCommandGroup
+        If _Commands Is Nothing Then Return ""
         Return _Commands.CommandInfos(i).CommandGroup
     End Function
 
     Public Function GetCommandIconFile(ByVal i As Short) As String Implements IPBUTool.GetCommandIconFile
+        If _Commands Is Nothing Then Return ""
         Return _Commands.CommandInfos(i).CommandIcon
     End Function
 
     Public Function GetCommandStyle(ByVal i As Short) As Integer Implements IPBUTool.GetCommandStyle
+        If _Commands Is Nothing Then Return 0
         Return _Commands.CommandInfos(i).CommandStyle
     End Function
 
@@ -273,6 +279,7 @@ Public Class VALRETIATool
     Public Function GetEnvironmentCommands(ByVal EnvCatid As String) As System.Collections.ObjectModel.Collection(Of Integer) Implements IPBUTool.GetEnvironmentCommands
 
         Dim CommandIDs As System.Collections.ObjectModel.Collection(Of Integer) = Nothing
+        If _Commands Is Nothing Then Return CommandIDs
         For Each Env As EnvCommands In _Commands.Environments
             If EnvCatid.ToLower() = Env.Catid Then
                 CommandIDs = Env.CommandIDs
