@@ -133,6 +133,7 @@ Module GenTolFunctions
 #Region "Globale Funktionen"
 
     Private Declare Function GetDC Lib "user32" (ByVal hwnd As Integer) As Integer
+    Private Declare Function ReleaseDC Lib "user32" (ByVal hwnd As Integer, ByVal hdc As Integer) As Integer
     Private Declare Function GetDeviceCaps Lib "gdi32" (ByVal hdc As Integer, ByVal nIndex As Integer) As Integer
     Private Const LOGPIXELSX As Integer = 88
     Private Const LOGPIXELSY As Integer = 90
@@ -146,7 +147,9 @@ Module GenTolFunctions
         ' whole screen.
         RetVal = GetDC(hDC)
         ' Horizontal pixels per logical inch, e.g. 96 at 100 % scaling.
-        Return GetDeviceCaps(RetVal, LOGPIXELSX)
+        Dim Resolution As Integer = GetDeviceCaps(RetVal, LOGPIXELSX)
+        ReleaseDC(hDC, RetVal)
+        Return Resolution
 
     End Function
 
