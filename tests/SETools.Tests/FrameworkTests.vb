@@ -66,6 +66,24 @@ Public Class ProgramOptionsTests
         Directory.Delete(dir, True)
     End Sub
 
+    <Fact>
+    Public Sub ADoubleSavedInExponentFormReadsBack()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "setools-opt-" & Guid.NewGuid().ToString("N"))
+        Dim written As New ProgramOptions("SampleTool") With {.PrivatePath = dir, .PrivateOptType = ProgramOptions.OptTypePrivate.OptTypeXML}
+        Dim opt As New SampleOptions()
+        written.AddPrivateOption(opt)
+        Assert.True(written.InitializePrivate())
+        opt.Factor = 0.00001
+        written.SaveUserChanges()
+
+        Dim reread As New ProgramOptions("SampleTool") With {.PrivatePath = dir, .PrivateOptType = ProgramOptions.OptTypePrivate.OptTypeXML}
+        Dim back As New SampleOptions()
+        reread.AddPrivateOption(back)
+        Assert.True(reread.InitializePrivate())
+        Assert.Equal(0.00001, back.Factor)
+        Directory.Delete(dir, True)
+    End Sub
+
     <Theory>
     <InlineData(ProgramOptions.OptTypePrivate.OptTypeXML)>
     <InlineData(ProgramOptions.OptTypePrivate.OptTypeIni)>

@@ -304,8 +304,7 @@ Public Class ProgramOptions
 
         If _ErrPrivateString = "" Then
             ' Example: path "D:\Cfg", program "Tool" and type Ini give "D:\Cfg\Tool.INI". Because
-            ' p already contains _PrivatePath, the second Combine returns p unchanged when
-            ' _PrivatePath is rooted.
+            ' p already contains _PrivatePath, p is used as the file name as it is.
             p = System.IO.Path.Combine(_PrivatePath, _ProgName)
             Select Case (_PrivateOptType)
                 Case OptTypePrivate.OptTypeIni : p &= ".INI"
@@ -313,7 +312,7 @@ Public Class ProgramOptions
                 Case OptTypePrivate.OptTypeConf : p &= ".Config"
                 Case OptTypePrivate.OptTypeReg : Exit Select
             End Select
-            _PrivateFileName = System.IO.Path.Combine(_PrivatePath, p)
+            _PrivateFileName = p
         End If
 
     End Sub
@@ -417,7 +416,7 @@ Public Class ProgramOptions
         ' value.
         If Not HasProfileValueByType(TheProfile, ProfileSect, ProfileEntry, ValType) Then Return DefaultValue
 
-        Ret = Nothing
+        Ret = DefaultValue
         'first cycle for all primitive and all Enum types: Int, UInt, Bool, Double, String, etc and of Optype Enum:
         If ValType.IsPrimitive() Then
             Select Case (ValType.Name)
@@ -453,7 +452,7 @@ Public Class ProgramOptions
                         Return DefaultValue
                     End If
                     Dim x As Double = 0.0
-                    If Double.TryParse(y.ToString, Globalization.NumberStyles.Number, cultinfo, x) Then
+                    If Double.TryParse(y.ToString, Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, cultinfo, x) Then
                         Ret = x
                     End If
 
@@ -465,7 +464,7 @@ Public Class ProgramOptions
                         Return DefaultValue
                     End If
                     Dim x As Single = 0.0
-                    If Double.TryParse(y.ToString, Globalization.NumberStyles.Number, cultinfo, x) Then
+                    If Double.TryParse(y.ToString, Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, cultinfo, x) Then
                         Ret = x
                     End If
 
