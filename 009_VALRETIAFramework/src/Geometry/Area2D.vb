@@ -44,7 +44,7 @@ Namespace Geometry
             _XMax = Area.XMax
             _YMin = Area.YMin
             _YMax = Area.YMax
-            _areadefined = True
+            _areadefined = Area._areadefined
         End Sub
         ''' <summary>
         ''' Creates an area from the max and min x and y from two points
@@ -214,11 +214,12 @@ Namespace Geometry
         ''' </summary>
         ''' <param name="Source">Source Area to copy</param>
         Public Sub Copy(ByVal Source As Area2D)
-            ' Only the bounds are copied. This area keeps its own defined flag.
+            ' The bounds and the defined flag are copied from the source.
             _XMin = Source.XMin
             _XMax = Source.XMax
             _YMin = Source.YMin
             _YMax = Source.YMax
+            _areadefined = Source._areadefined
 
         End Sub
         ''' <summary>
