@@ -182,7 +182,7 @@ Namespace Geometry
             ' Both lines must be normalized
             If (IsNormalized And Line.IsNormalized) = True Then
                 'Compare normals instead of Points because rounding error occur due to point normalizing
-                Return (pN = Line.pN)
+                Return (pN = Line.pN Or pN = -Line.pN)
             Else
                 Return False
             End If
@@ -192,7 +192,7 @@ Namespace Geometry
             ' Both lines must be normalized
             If (IsNormalized And Line.IsNormalized) = True Then
                 'Compare normals instead of Points because rounding error occur due to point normalizing
-                Return (pN = Line.pN And System.Math.Abs(c - Line.c) <= CompTolerance)
+                Return (pN = Line.pN And System.Math.Abs(c - Line.c) <= CompTolerance) Or (pN = -Line.pN And System.Math.Abs(c + Line.c) <= CompTolerance)
             Else
                 Return False
             End If
@@ -248,7 +248,8 @@ Namespace Geometry
             ' Return a line that is perpendicular to the current line and 
             ' which passes through a point given as parameter
             Dim cpt As Point2D = PointOnLineNearestPoint(p)
-            ' A point already on the line gives p = cpt, so the new line has a zero direction.
+            ' A point already on the line gives p = cpt, so the normal supplies the direction.
+            If cpt = p Then cpt = p + N
             Return New Line2D(p, cpt)
         End Function
 
