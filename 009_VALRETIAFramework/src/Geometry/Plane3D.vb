@@ -220,6 +220,10 @@ Namespace Geometry
             If b.D <> 0 Then
 
                 PM = a.D / b.D
+            ElseIf Not IsZero(a.D) Then
+                Return False
+            Else
+                Return New Point3D(a.A, a.B, a.C).Cross(New Point3D(b.A, b.B, b.C)).IsOrigin()
             End If
             Return (MathExt.EqualWithTolerance(a.A, b.A * PM, CompTolerance) And MathExt.EqualWithTolerance(a.B, b.B * PM, CompTolerance) And MathExt.EqualWithTolerance(a.C, b.C * PM, CompTolerance))
         End Operator
