@@ -400,7 +400,7 @@ Namespace Geometry
             End If
          Else
             If valS - valR >= 0 And valQ - valS >= 0 Then
-               Return (valR - valS) / den
+               Return (valS - valQ) / den
             ElseIf valR - valS < 0 Then
                Return -1.0
             Else
