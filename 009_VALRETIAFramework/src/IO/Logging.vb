@@ -86,7 +86,8 @@ Namespace IO
          Set(ByVal Value As LogMethod)
             ' Every assignment clears the file name, so set LoggingFilename after this property.
             Select Case Value
-               Case LogMethod.LogToTextfile
+               Case LogMethod.LogToTextfile, LogMethod.LogDebugOnly
+                  mLogMethod = Value
                   mLogFileName = ""
                Case Else
                   mLogMethod = LogMethod.LogToTextfile
