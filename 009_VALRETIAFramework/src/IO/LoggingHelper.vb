@@ -20,7 +20,7 @@ Namespace IO
       ' "MyApp.log4net.config", and it must match exactly. If no resource matches, configStream is
       ' Nothing.
       log4net.Config.XmlConfigurator.Configure(configStream)
-      configStream.Close()
+      If configStream IsNot Nothing Then configStream.Close()
 
    End Sub
 
