@@ -39,9 +39,9 @@ Namespace Math
       ''' <returns>Status if values are in the range tolerated in range: Val1-CompareTolerance =< Val2 <= Val2+CompareTolerance</returns>
       ''' <remarks></remarks>
       Public Function EqualWithTolerance(ByVal Val1 As Double, ByVal Val2 As Double, ByVal CompareTolerance As Double) As Boolean
-         ' The comparison is strict. With CompareTolerance 0 even identical values are not equal,
+         ' The comparison is inclusive. With CompareTolerance 0 identical values are equal,
          ' and a NaN operand always gives False.
-         Return System.Math.Abs(Val1 - Val2) < CompareTolerance
+         Return System.Math.Abs(Val1 - Val2) <= CompareTolerance
       End Function
 
    End Module
