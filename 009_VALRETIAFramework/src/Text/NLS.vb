@@ -100,7 +100,7 @@ Namespace Text
                 ' Übersetzungen neu laden
                 ' First directly search for the requested file
                 ' Check if directory exists
-                If Not BuildLangFileName() = Nothing Then
+                If BuildLangFileName() IsNot Nothing Then
                     ' Check if file was found
                     If LoadLangStrings() = -1 Then
                         ' reset to default language 
@@ -124,6 +124,7 @@ Namespace Text
             Get
                 ' Drops the "\" that the setter appends, so callers get the path as they passed
                 ' it.
+                If _LangFilePath = "" Then Return ""
                 Return _LangFilePath.Substring(0, _LangFilePath.Length - 1)
             End Get
             Set(ByVal value As String)
@@ -459,7 +460,7 @@ Namespace Text
                             GetLangFilename = fi.Name
                             ' Takes the five characters before ".txt", e.g. "A04_lan_en-GB.txt"
                             ' gives "en-GB".
-                            ResultCulture = s.Substring(s.IndexOf(".txt") - 5, 5)
+                            ResultCulture = s.Substring(s.IndexOf(".txt", StringComparison.OrdinalIgnoreCase) - 5, 5)
                         Next
 
                         ' In case of nothing found
@@ -472,6 +473,9 @@ Namespace Text
                         End If
 
                     Catch ex As Exception
+                        GetLangFilename = ""
+                        ResultCulture = ""
+                        _LastError = ex.Message
                     End Try
                 End If
             End If
@@ -503,7 +507,7 @@ Namespace Text
                     ' inserted value.
                     aParts = Split(sData, ")")
                     If aParts(0) = "" Then
-                        getInsert = "(?)" & sData.Substring(2)
+                        getInsert = "(?)" & sData.Substring(1)
                         RC = NLERR_NO_INSERT_VALUE
                         _LastError = "No ')' found"
                     Else
