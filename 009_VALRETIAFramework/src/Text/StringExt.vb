@@ -63,7 +63,7 @@ Public Module StringExtensions
                 End If
             End If
         Catch ex As Exception
-
+            startIndex = -1
         End Try
 
         Return Result
@@ -142,9 +142,9 @@ Public Module StringExtensions
                 ' The comparison is exact and case-sensitive.
                 If gefunden.Equals(tokenName) Then
                     Result = Result.Substring(0, iStart) & replacementText & Result.Substring(iEnd + iEndLength)
-                    ' The search restarts at the inserted text, so markers inside the replacement
-                    ' are scanned again.
-                    iStart = Result.IndexOf(startMarker, iStart)
+                    ' The search resumes after the inserted text, so markers inside the replacement
+                    ' are not scanned again.
+                    iStart = Result.IndexOf(startMarker, iStart + Len(replacementText))
                 Else
                     iStart = Result.IndexOf(startMarker, iEnd + iEndLength)
                 End If
