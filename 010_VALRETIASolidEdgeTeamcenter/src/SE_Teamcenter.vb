@@ -74,7 +74,7 @@ Public Module SE_Teamcenter
 
             ' The version is read only once, from the major part of the application version. A
             ' value set earlier through SEVersion is kept.
-            If _SEVersion = 0 Then _SEVersion = New Version(oApp.Version).Major
+            If _SEVersion = 0 Then SEVersion = New Version(oApp.Version).Major
 
             ' Cleared on every call. A non-empty CachePath is what separates offline and logged-in
             ' from the other states.
@@ -304,6 +304,7 @@ Public Module SE_Teamcenter
         End Try
 
 
+        If ItemIDArray Is Nothing Then Exit Function
         For Each DocFilename As Object In ItemIDArray
             If String.IsNullOrEmpty(Filter) Then
                 GetFilteredDatasetNames.Add(DocFilename.ToString.ToLower)
