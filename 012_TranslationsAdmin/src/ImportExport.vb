@@ -47,7 +47,7 @@ Module ImportExport
         For Each table As DataTable In ImportDS.Tables
             'check if table.tablename = (category) exists in the translations
             'if not finding category do nothing with the table / data
-            If T.CategoryIndex(table.TableName) > 0 Then
+            If T.CategoryIndex(table.TableName) >= 0 Then
                 'check language availability
                 For i As Integer = 0 To table.Columns.Count - 1
                     'skip id column
@@ -71,7 +71,10 @@ Module ImportExport
                         If Not String.IsNullOrEmpty(row(i).ToString()) Then
                             ' The table name is the category and row(0) the key. An existing text
                             ' is replaced only when OverwriteTranslations is set.
-                            If T.AddTranslation(table.TableName, table.Columns(i).ColumnName, row(0), row(i), OverwriteTranslations) Then
+                            ' Rows of the internal category (ID 0) are the category names.
+                            If If(T.CategoryIndex(table.TableName) = 0,
+                                  T.AddCategoryTranslation(row(0), table.Columns(i).ColumnName, row(i), OverwriteTranslations),
+                                  T.AddTranslation(table.TableName, table.Columns(i).ColumnName, row(0), row(i), OverwriteTranslations)) Then
                                 DataUpdated = True
                             End If
                         End If

@@ -98,6 +98,30 @@ Public Class TranslationsTests
     End Sub
 
     <Fact>
+    Public Sub InternalCategorySheetMergesBack()
+        Dim t As LangTranslationsEdit = OpenCopy()
+        Dim ds As DataSet = t.GetTranslationDataSet("INTERN", t.GetLanguages())
+        ds.Tables("INTERN").Rows.Find("GENERAL")("DE") = "Allgemeines"
+        Dim xlsx As String = Path.ChangeExtension(t.SourceFile, ".xlsx")
+        Assert.True(CreateExcelFile.CreateExcelDocument(ds, xlsx))
+        Dim merged As Boolean
+        Assert.Empty(Answering(DialogResult.OK, Sub() merged = ImportExport.MergeImportToTranslations(t, ImportExport.ImportExcelFileToDataset(xlsx, 1, 2), True)))
+        Assert.True(merged)
+        Assert.Equal("Allgemeines", t.GetTranslation("INTERN", "DE", "GENERAL"))
+    End Sub
+
+    <Fact>
+    Public Sub SaveThatCannotWriteIsReported()
+        Using form As FormTransAdmin = OpenForm()
+            form.CboLang.SelectedIndex = 2 ' IT, no translations: deleting it is a change to save
+            _Messages.AddRange(Answering(DialogResult.Yes, Sub() form.MenuDeleteLang.PerformClick()))
+            Directory.Delete("Preferences", True)
+            Assert.Single(Answering(DialogResult.OK, Sub() form.BtnSave.PerformClick()))
+            Assert.True(form.Translations.DataChanged)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EmptyCellsOfAWorkbookMadeElsewhereAreSkipped()
         ' Merge.xlsx is written as Excel writes (shared strings; the empty DE cell of MsgHello left out).
         Dim t As LangTranslationsEdit = OpenCopy()
