@@ -525,7 +525,7 @@ Public Class LangTranslationsEdit
     Public Function ChangeKey(Category As String, Lang As String, OldKey As String, OldPrimText As String, NewKey As String, NewPrimText As String) As Boolean
         Dim CateID = CategoryIndex(Category)
         Dim LangID = LanguageIndex(Lang)
-        If CateID < 0 And LangID <= 0 Then Return False
+        If CateID < 0 Or LangID <= 0 Then Return False
         Dim TranRowQ = From trans In Dataset.Tables(DT_TRAN)
                        Where trans.Field(Of Int32)("CategoryID") = CateID _
                        And trans.Field(Of String)("Keyword") = OldKey
