@@ -362,7 +362,11 @@ Public Class FormTransAdmin
     End Sub
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSave.Click
-        Translations.SaveToXMLFile(True)
+        Try
+            Translations.SaveToXMLFile(True)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+        End Try
 
     End Sub
 

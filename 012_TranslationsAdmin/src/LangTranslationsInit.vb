@@ -31,7 +31,7 @@ Public Class LangTranslationsInit
                 Dim mode As XmlWriteMode = XmlWriteMode.IgnoreSchema
                 If CreateSchema Then mode = XmlWriteMode.WriteSchema
 
-                ' If WriteXml throws, the catch returns False and neither the change flag nor the
+                ' If WriteXml throws, the exception reaches the caller and neither the change flag nor the
                 ' source file is touched, so a later save retries.
                 Dataset.WriteXml(DataSetFile, mode)
                 ' The flag is cleared and the source file switched only after a successful write,
@@ -40,12 +40,12 @@ Public Class LangTranslationsInit
                 Me._SourceFile = DataSetFile
                 Return True
             Else
-                ' False here looks the same as a failed write, so callers cannot tell "nothing to
-                ' do" from an error.
+                ' False here means only "nothing to do"; a failed write throws instead, so callers
+                ' can tell the two apart.
                 Return False    'no need to write, file already exist and no date changed
             End If
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
 
