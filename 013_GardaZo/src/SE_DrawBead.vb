@@ -827,11 +827,11 @@ Module SE_DrawBead
                 m_oSelectedObject = oIn
                 m_bObjectInView = False
 
-            ' The view is stored here, but m_bObjectInView stays False, so no view-to-sheet
+            ' The view is stored here and m_bObjectInView is set, so view-to-sheet
             ' conversion is applied to this element.
             Case -2074243498, -1804156302, 877758166 'Kreis, Bogen, Linie mit Zeichenansicht
                 m_oSelectedObject = oIn
-                m_bObjectInView = False
+                m_bObjectInView = True
                 m_oSelectedView = m_oSelectedObject.DrawingView
 
             Case -768828720 'Element innerhalb einer Zeichenansicht
@@ -884,7 +884,7 @@ Module SE_DrawBead
                 m_BeadCount = GetBeadArcCount(gSelectedObjectType, m_LineLenght, gdBeadSize, FunctionName)
                 ' A count of 0 means the length was too short or too long and the message has
                 ' already been shown; no highlight is created.
-                If m_BeadCount = 0 Then Exit Function
+                If m_BeadCount = 0 Then ReleaseCOM(oSheet) : Exit Function
                 GetSelectedObject = True
                 If m_pStart Is Nothing Then m_pStart = New Geometry.Point2D
                 If m_pEnd Is Nothing Then m_pEnd = New Geometry.Point2D
@@ -923,7 +923,7 @@ Module SE_DrawBead
                 gSelectedObjectType = DrawMode.MODE_CIRCLE
                 m_LineLenght = m_oSelectedObject.Circumference
                 m_BeadCount = GetBeadArcCount(gSelectedObjectType, m_LineLenght, gdBeadSize, FunctionName)
-                If m_BeadCount = 0 Then Exit Function
+                If m_BeadCount = 0 Then ReleaseCOM(oSheet) : Exit Function
                 GetSelectedObject = True
                 If m_pCenter Is Nothing Then m_pCenter = New Geometry.Point2D
                 m_oSelectedObject.GetCenterPoint(m_pCenter.x, m_pCenter.y)
@@ -964,7 +964,7 @@ Module SE_DrawBead
                 ' give 0.0314, which is 6 beads of 0.005657.
                 m_LineLenght = m_oSelectedObject.SweepAngle * m_dCircleRadius
                 m_BeadCount = GetBeadArcCount(gSelectedObjectType, m_LineLenght, gdBeadSize, FunctionName)
-                If m_BeadCount = 0 Then Exit Function
+                If m_BeadCount = 0 Then ReleaseCOM(oSheet) : Exit Function
                 GetSelectedObject = True
                 If m_pCenter Is Nothing Then m_pCenter = New Geometry.Point2D
                 If m_pStart Is Nothing Then m_pStart = New Geometry.Point2D
