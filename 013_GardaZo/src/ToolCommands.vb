@@ -109,7 +109,7 @@ Friend Class ToolCommands
     ''--------------------------------------------------------------------------
     Private Sub Cmd_Deactivate() Handles m_SECommand.Deactivate
         DeactivateCommand(m_SEAppl)
-        m_Form.Hide()
+        If m_Form IsNot Nothing Then m_Form.Hide()
         ' Stops Idle from showing the form and makes the next Activate call ReactivateCommand.
         _IsDeactivated = True
     End Sub
@@ -125,14 +125,16 @@ Friend Class ToolCommands
         Call TerminateCommand(m_SEAppl)
         gCmdNLS = Nothing
         _IsDeactivated = False
-        m_Form.Close()
+        If m_Form IsNot Nothing Then m_Form.Close()
         _IsStarted = False
         ' References are cleared before Dispose, and m_Form is set to Nothing so the next Activate
         ' builds a new form.
-        m_Form.SECmd = Nothing
-        m_Form.SEAppl = Nothing
-        m_Form.Dispose()
-        m_Form = Nothing
+        If m_Form IsNot Nothing Then
+            m_Form.SECmd = Nothing
+            m_Form.SEAppl = Nothing
+            m_Form.Dispose()
+            m_Form = Nothing
+        End If
     End Sub
     ''--------------------------------------------------------------------------
     Private Sub Cmd_Idle(ByVal lCount As Integer, ByRef pbMore As Boolean) Handles m_SECommand.Idle
@@ -141,7 +143,7 @@ Friend Class ToolCommands
         If Not _IsDeactivated And Not gIsHiddenByStep Then
             ' WindowState 1 hides the form. Any other state raises it, in floating mode only.
             If m_SEAppl.WindowState = 1 Then
-                m_Form.Hide()
+                If m_Form IsNot Nothing Then m_Form.Hide()
             Else
                 FormToTop(False)
             End If
