@@ -194,14 +194,17 @@ Public Class VALRETIATool
         m_CommandGroups = Nothing
         m_CommandIcons = Nothing
         m_CommandStyles = Nothing
-        For EnvIdx As Integer = 0 To m_Environments.Length - 1
-            m_Environments(EnvIdx).CommandIdxs = Nothing
-        Next
+        If m_Environments IsNot Nothing Then
+            For EnvIdx As Integer = 0 To m_Environments.Length - 1
+                m_Environments(EnvIdx).CommandIdxs = Nothing
+            Next
+        End If
         m_Environments = Nothing
 
         m_Nls = Nothing
         m_SEApplication = Nothing
         m_MyCommand = Nothing
+        TerminateTool = True
 
     End Function
 

@@ -132,9 +132,11 @@ Public Class VALRETIATool
         m_CommandIcons = Nothing
         m_CommandStyles = Nothing
 
-        For i As Integer = 0 To m_Environments.Length - 1
-            m_Environments(i).CommandIdxs = Nothing
-        Next
+        If m_Environments IsNot Nothing Then
+            For i As Integer = 0 To m_Environments.Length - 1
+                m_Environments(i).CommandIdxs = Nothing
+            Next
+        End If
 
         m_Environments = Nothing
 
@@ -142,7 +144,7 @@ Public Class VALRETIATool
 
         m_SEApplication = Nothing
 
-        Return bError
+        Return Not bError
     End Function
     ''/* *** Get command count ************** */
     Public Function GetCommandCount() As Integer Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.GetCommandCount
