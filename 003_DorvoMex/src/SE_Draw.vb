@@ -257,7 +257,7 @@ Module SE_Draw
             ' reported with MsgIntersectOnLine.
             If lParam1 >= 0 Or lParam2 >= 0 Then
                 Dim Tnr As Integer
-                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgIntersectOnLine", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
+                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgIntersectOnLine", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
                 Exit Function
             End If
 
@@ -337,7 +337,7 @@ Module SE_Draw
             End If
         Else
             Dim Tnr As Integer
-            MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgParallel", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
+            MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgParallel", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
         End If
         ' Reached after success and after the parallel message.
         oDrawingSheet.Activate()
@@ -447,7 +447,7 @@ Module SE_Draw
         ElseIf CmdStep = RndTan.CommandStep.STEP_SECOND_LINE Then
             ' A sheet line cannot be paired with a line in a view.
             If SelectedLineMode = LineMode.LineOnSheet Then
-                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgNoViewAllowed", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
+                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgNoViewAllowed", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
                 Exit Function
             End If
 
@@ -456,7 +456,7 @@ Module SE_Draw
             ' Both lines must share the view, matched by Name, because constraints and Update go
             ' through oSelectedView alone.
             If oSelectedDrView2.Name <> oSelectedView.Name Then
-                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgWrongView", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
+                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgWrongView", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
                 Exit Function
             End If
             oSelectedDVLine2 = oLineRef.Object
@@ -496,14 +496,14 @@ Module SE_Draw
             Line2d_1 = V2LineThroughTwoPoints(pStart1, pEnd1)
         ElseIf CmdStep = RndTan.CommandStep.STEP_SECOND_LINE Then
             If SelectedLineMode = LineMode.LineOnSheet Then
-                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgNoViewAllowed", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
+                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgNoViewAllowed", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
                 Exit Function
             End If
 
             'Line2d
             oSelectedDrView2 = oLineRef.ImmediateParent
             If oSelectedDrView2.Name <> oSelectedView.Name Then
-                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgWrongView", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
+                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgWrongView", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
                 Exit Function
             End If
 
@@ -540,7 +540,7 @@ Module SE_Draw
             Line2d_1 = V2LineThroughTwoPoints(pStart1, pEnd1)
         ElseIf CmdStep = RndTan.CommandStep.STEP_SECOND_LINE Then
             If SelectedLineMode <> LineMode.LineOnSheet Then
-                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgWrongView", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
+                MsgBox(RndTan.gCmdNLS.GetNLString("Cmd1.MsgWrongView", Tnr), MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, RndTan.gsLocalToolName)
                 Exit Function
             End If
 
