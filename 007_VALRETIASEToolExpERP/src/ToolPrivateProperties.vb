@@ -6,7 +6,7 @@ Imports System.xml.serialization
 ''' Persisted with XmlSerializer, so every public read/write property becomes XML, and a
 ''' parameterless constructor must remain.
 ''' </summary>
-Friend Class ToolPrivateProperties
+Public Class ToolPrivateProperties
 
     ''' <summary>
     ''' default value for Form topology
