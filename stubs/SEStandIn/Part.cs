@@ -1,7 +1,7 @@
 // Part of the SE stand-in (stubs/SEStandIn): Solid Edge is a host program and is not rebuilt.
 // Part and sheet-metal documents: a document file whose first line is `part ...` or
-// `sheetmetal ...` (summary fields: see Document.002.cs). They hold no elements of their own
-// here; other parts add theirs (properties, material, ...) in partial files Part.<PartNo>.cs.
+// `sheetmetal ...` (summary fields: see Document.Summary.cs). They hold no elements of their own
+// here; other parts add theirs (properties, material, ...) in partial files Part.*.cs.
 // A kind that reads more fields of the first line overrides Read/Write and calls base first.
 namespace SEStandIn
 {

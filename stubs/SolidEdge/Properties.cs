@@ -2,7 +2,7 @@
 // host program and is not rebuilt): a document's property sets (SummaryInformation,
 // DocumentSummaryInformation, ExtendedSummaryInformation, ProjectInformation, MechanicalModeling,
 // Custom), read by the properties library (005 SEProperties) and the ERP export (007). The SE
-// stand-in (stubs/SEStandIn/Properties.007.cs) implements them; a document answers `Properties`
+// stand-in (stubs/SEStandIn/Properties.cs) implements them; a document answers `Properties`
 // late-bound.
 namespace SolidEdgeFramework_VALRETIA
 {

@@ -1,6 +1,6 @@
 // Stand-in declarations (Solid Edge framework-support type library; Solid Edge is not rebuilt):
 // the 2D relations that Intersection Point 2D (003) adds between lines. The SE stand-in
-// (stubs/SEStandIn/Relations.003.cs) implements them.
+// (stubs/SEStandIn/Relations.cs) implements them.
 namespace SolidEdgeFrameworkSupport_VALRETIA
 {
     using System.Runtime.InteropServices;

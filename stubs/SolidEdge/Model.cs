@@ -2,7 +2,7 @@
 // Edge is not rebuilt): what the 005 library's model classes call - coordinate systems
 // (SECoordinateSystems), 3D relations between occurrences, topology (edges, faces, circles),
 // attribute sets (SEAttributes) and variables (SEVariables). The SE stand-in
-// (stubs/SEStandIn/Model.005.cs) implements the members of the documents and occurrences.
+// (stubs/SEStandIn/Model.SheetAndModelMembers.cs) implements the members of the documents and occurrences.
 namespace SolidEdgePart_VALRETIA
 {
     using System.Collections;

@@ -1,7 +1,7 @@
 // Stand-in declarations for Solid Edge's assembly type library (assembly documents and their
 // occurrences). Solid Edge is a host program and is not rebuilt: only the members the suite
-// calls; the SE stand-in (stubs/SEStandIn/Assembly.002.cs) implements them. Base file of the
-// assembly types: other parts add their members in their own files (Assembly.<PartNo>.cs).
+// calls; the SE stand-in (stubs/SEStandIn/Assembly.cs) implements them. Base file of the
+// assembly types: other parts add their members in their own files (Assembly.*.cs).
 namespace SolidEdgeAssembly_VALRETIA
 {
     using System.Collections;

@@ -1,7 +1,7 @@
 // Stand-in declarations (Solid Edge draft and framework-support type libraries; Solid Edge is not
 // rebuilt): what the 005 library (DraftBoundary, SE_2dArea) reads on a sheet to find its frame
 // and title block - the sheet setup, the background sheet, line strings, text boxes, balloons and
-// block occurrences. The SE stand-in (stubs/SEStandIn/Draft.005.cs) implements them.
+// block occurrences. The SE stand-in (stubs/SEStandIn/Draft.FrameElements.cs) implements them.
 namespace SolidEdgeDraft_VALRETIA
 {
     using System.Collections;

@@ -1,6 +1,6 @@
 // Part of the SE stand-in (stubs/SEStandIn): Solid Edge is a host program and is not rebuilt.
 // The document-file lines of what the 005 library (DraftBoundary, SE_2dArea) reads on a sheet
-// (the members themselves: Model.005.cs):
+// (the members themselves: Model.SheetAndModelMembers.cs):
 //   setup width=0.42 height=0.297 [background=<sheet name>] [showbackground=0]   (the sheet's setup)
 //   linestring points=x1,y1;x2,y2;...                      (a polyline)
 //   textbox x=.. y=.. width=.. height=.. [text=..]         (x, y: the top-left corner)

@@ -2,9 +2,9 @@
 // The members that the 005 library (VALRETIA.SolidEdge: DraftBoundary, SE_2dArea,
 // SECoordinateSystems, SEAttributes, SEVariables) calls on sheets, groups, dimensions and model
 // documents: a sheet's line strings, text boxes, balloons and block occurrences are the elements
-// of those kinds it holds (their document-file lines: Draft.005b.cs), its setup is its `setup`
+// of those kinds it holds (their document-file lines: Draft.FrameElements.cs), its setup is its `setup`
 // line or the A4 landscape default, its background the sheet that line names; a dimension's
-// Expose and a coordinate system's geometry are in Model.005b.cs; assembly references and 3D
+// Expose and a coordinate system's geometry are in Model.CoordinateSystemsAndVariables.cs; assembly references and 3D
 // relations are recorded as they are added.
 namespace SEStandIn
 {
@@ -20,7 +20,7 @@ namespace SEStandIn
     public partial class Sheet
     {
         private readonly SheetSetup _defaultSetup = new SheetSetup();
-        /// <summary>The sheet's `setup` line (Draft.005b.cs), or the A4 landscape default without a background.</summary>
+        /// <summary>The sheet's `setup` line (Draft.FrameElements.cs), or the A4 landscape default without a background.</summary>
         internal SheetSetup Setup { get { return Of<SheetSetup>().FirstOrDefault() ?? _defaultSetup; } }
         public FD.SheetSetup SheetSetup { get { return Setup; } }
         public bool BackgroundVisible { get { return Setup.ShowBackground && Background != null; } set { Setup.ShowBackground = value; } }
@@ -143,7 +143,7 @@ namespace SEStandIn
     {
         private int _expose;
         private string _exposedAs;
-        /// <summary>1 when the dimension's value is exposed as a custom property named ExposeName (Model.005b.cs).</summary>
+        /// <summary>1 when the dimension's value is exposed as a custom property named ExposeName (Model.CoordinateSystemsAndVariables.cs).</summary>
         public int Expose { get { return _expose; } set { _expose = value; Exposure.Apply(this, _expose, ExposeName, Value, ref _exposedAs); } }
         public string ExposeName { get; set; } = "";
     }
@@ -154,7 +154,7 @@ namespace SEStandIn
         public FP.ModelingModeConstants ModelingMode { get; set; } = FP.ModelingModeConstants.seModelingModeOrdered;
     }
 
-    /// <summary>A coordinate system of a part (origin and axes: Model.005b.cs).</summary>
+    /// <summary>A coordinate system of a part (origin and axes: Model.CoordinateSystemsAndVariables.cs).</summary>
     public partial class CoordinateSystem : Element, FP.CoordinateSystem
     {
     }

@@ -1,5 +1,5 @@
 // Stand-in declarations for a draft's links to its models (Solid Edge's draft type library; not
-// rebuilt). The SE stand-in (stubs/SEStandIn/Draft.002.cs) implements them.
+// rebuilt). The SE stand-in (stubs/SEStandIn/Draft.ModelLinks.cs) implements them.
 namespace SolidEdgeDraft_VALRETIA
 {
     using System.Collections;

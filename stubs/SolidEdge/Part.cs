@@ -1,7 +1,7 @@
 // Stand-in declarations for Solid Edge's part type library (part and sheet-metal documents).
 // Solid Edge is a host program and is not rebuilt: only the members the suite calls; the SE
-// stand-in (stubs/SEStandIn/Part.002.cs) implements them. Base file of the model documents: other
-// parts add their members in their own files (Part.<PartNo>.cs) as partial interfaces.
+// stand-in (stubs/SEStandIn/Part.cs) implements them. Base file of the model documents: other
+// parts add their members in their own files (Part.*.cs) as partial interfaces.
 namespace SolidEdgePart_VALRETIA
 {
     using System.Runtime.InteropServices;

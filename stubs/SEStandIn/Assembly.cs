@@ -7,7 +7,7 @@
 // (OccurrenceDocument), so sub-assemblies reach their own occurrences: SubOccurrences walk them
 // as seen from the top assembly. A sub-occurrence's visibility belongs to the top assembly and is
 // kept there as a line `subvisible path=sub.asm:1/bolt.par:1 visible=0`. Other parts add their
-// members in partial files Assembly.<PartNo>.cs.
+// members in partial files Assembly.*.cs.
 namespace SEStandIn
 {
     using System;

@@ -6,7 +6,7 @@
 // (thickness in metres). GetGlobalParameter answers the material (igPartMaterial) and the
 // sheet-metal thickness (igMaterialThickness); the material table (Application.GetMaterialTable)
 // answers the gauge a sheet-metal document uses. The properties MechanicalModeling/Material and
-// ExtendedSummaryInformation/Hardware are the same data (Properties.007.cs).
+// ExtendedSummaryInformation/Hardware are the same data (Properties.cs).
 namespace SEStandIn
 {
     using System;

@@ -7,7 +7,7 @@
 //   property set=Custom name=Finish value=painted [type=string|long|double|bool|date]
 // (set defaults to Custom). Title, Author, Last Author, Document Number and Revision are the
 // document's summary information (first line: title, author, lastsavedby, documentnumber,
-// revision), Material and Hardware its model data (Part.007.cs): a property line naming one of
+// revision), Material and Hardware its model data (Part.ModelData.cs): a property line naming one of
 // them sets that data.
 namespace SEStandIn
 {

@@ -1,6 +1,6 @@
 // Stand-in declarations (Solid Edge assembly type library; Solid Edge is not rebuilt): the
 // occurrence flags, kinds and custom values that the ERP export (007) reads for its BOM lines.
-// The SE stand-in (stubs/SEStandIn/Assembly.007.cs) implements them.
+// The SE stand-in (stubs/SEStandIn/Assembly.OccurrenceData.cs) implements them.
 namespace SolidEdgeAssembly_VALRETIA
 {
     public partial interface AssemblyDocument

@@ -2,7 +2,7 @@
 // (002) and the Teamcenter library (010) call: document status and summary info, the
 // application's events, where-used search, the PDM object (SolidEdgeTCE) and the add-in
 // interfaces. Solid Edge is a host program and is not rebuilt; the SE stand-in
-// (stubs/SEStandIn/*.002.cs) implements these members.
+// (stubs/SEStandIn: Application.Documents.cs, Document.Summary.cs, AddIn.cs) implements these members.
 namespace SolidEdgeFramework_VALRETIA
 {
     using System.Collections;
