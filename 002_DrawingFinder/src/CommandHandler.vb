@@ -379,7 +379,7 @@ Partial Friend Class CommandHandler
         If CmdDefinition.DoDialog AndAlso ActiveDialog.DialogFloating Then
             ' While the host reports WindowState 1 the form is hidden. In any other state it is
             ' shown and raised.
-            If _SEApp.WindowState = 1 Then
+            If _SEApp.WindowState = SolidEdgeFramework_VALRETIA.SeWindowState.seWindowStateMinimize Then
                 FormSwitchDisplay(False)
                 Return
             End If
@@ -389,7 +389,7 @@ Partial Friend Class CommandHandler
         End If
         ' A command bar hidden here is shown again once the host leaves WindowState 1.
         If CmdDefinition.DoCommandBar Then
-            If _SEApp.WindowState = 1 Then
+            If _SEApp.WindowState = SolidEdgeFramework_VALRETIA.SeWindowState.seWindowStateMinimize Then
                 FormSwitchDisplay(False)
                 Return
             End If

@@ -171,7 +171,7 @@ Friend Class ToolCommands
         If _IsDeactivated = False Then
             ' A window state of 1 hides the form. Otherwise the form is shown only when lCount >
             ' 0; lCount 0 leaves it unchanged.
-            If VALRETIATool.SEApplication.WindowState = 1 Then
+            If VALRETIATool.SEApplication.WindowState = SolidEdgeFramework_VALRETIA.SeWindowState.seWindowStateMinimize Then
                 FormToTop(True)
             ElseIf lCount > 0 Then
                 FormToTop(False)

@@ -146,7 +146,7 @@ Partial Class SECommand
 
    Private Sub CmdIdleHandler(ByVal lCount As Integer, ByRef pbMore As Boolean)
       If Not _IsDeactivated Then
-         If SEApplication.WindowState = 1 Then
+         If SEApplication.WindowState = SeWindowState.seWindowStateMinimize Then
             _TCommandInfo.DialogToTop(True)
          Else
             _TCommandInfo.DialogToTop(False)

@@ -141,7 +141,7 @@ Class ToolCommands
             'Do nothing
         Else
             'Falls ein Formular sich selbst hochstuft
-            If m_SEAppl.WindowState = 1 Then
+            If m_SEAppl.WindowState = SeWindowState.seWindowStateMinimize Then
                 FormToTop(True)
             Else
                 FormToTop(False)

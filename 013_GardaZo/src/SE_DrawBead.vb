@@ -117,8 +117,8 @@ Module SE_DrawBead
         ' everywhere below.
         gdBeadSize = (Weld2D.ConfUser.Config.BeadSize / 1000) * Sqrt(2.0)
 
-        oAppl.GetGlobalParameter(CType(8, ApplicationGlobalConstants), m_HighlightColor)
-        oAppl.GetGlobalParameter(CType(10, ApplicationGlobalConstants), m_SelectedElementColor)
+        oAppl.GetGlobalParameter(ApplicationGlobalConstants.seApplicationGlobalHighlightColor, m_HighlightColor)
+        oAppl.GetGlobalParameter(ApplicationGlobalConstants.seApplicationGlobalSelectedColor, m_SelectedElementColor)
 
         oLinStyls = oDoc.LinearStyles
         ' Saved before the probing below changes the active style, so RestoreSEEnvironment can

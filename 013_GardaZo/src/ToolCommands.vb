@@ -142,7 +142,7 @@ Friend Class ToolCommands
         ' otherwise it would pop up again.
         If Not _IsDeactivated And Not gIsHiddenByStep Then
             ' WindowState 1 hides the form. Any other state raises it, in floating mode only.
-            If m_SEAppl.WindowState = 1 Then
+            If m_SEAppl.WindowState = SolidEdgeFramework_VALRETIA.SeWindowState.seWindowStateMinimize Then
                 If m_Form IsNot Nothing Then m_Form.Hide()
             Else
                 FormToTop(False)

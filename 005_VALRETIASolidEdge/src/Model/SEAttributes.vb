@@ -263,7 +263,7 @@ Namespace Model
                             Exit For
                         End If
                         ' A new attribute from the string overload gets type 64.
-                        objAttr = objAttrSet.Add(AttrName, CType(64, AttributeTypeConstants))
+                        objAttr = objAttrSet.Add(AttrName, AttributeTypeConstants.seStringUnicode)
                         objAttr.Value = Value
                         ReleaseCOM(objAttr)
                         objAttr = Nothing
@@ -312,7 +312,7 @@ Namespace Model
                         End If
                         ' A new attribute from the Double overload gets type 5, which
                         ' GetDoubleValue filters on.
-                        objAttr = objAttrSet.Add(AttrName, CType(5, AttributeTypeConstants))
+                        objAttr = objAttrSet.Add(AttrName, AttributeTypeConstants.seDouble)
                         objAttr.Value = Value
                         ReleaseCOM(objAttr)
                         objAttr = Nothing
