@@ -75,7 +75,7 @@ Public Class ModelsAndDrafts
     ''' AddHandler and RemoveHandler must stay paired across show and hide. Elements must already
     ''' exist, which InitForm ensures during Load.
     ''' </summary>
-    Private Sub Form1_VisibleChanged(sender As Object, e As EventArgs) Handles MyBase.VisibleChanged
+    Private Sub ModelsAndDrafts_VisibleChanged(sender As Object, e As EventArgs) Handles MyBase.VisibleChanged
         If Me.Visible Then
             AddHandler Elements.IncrementProgress, AddressOf Elements_AdvanceProgress
             AddHandler Elements.SetProgressMax, AddressOf Elements_SetProgressMax

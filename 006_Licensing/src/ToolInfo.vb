@@ -131,7 +131,7 @@ Public Class ToolInfo
     ''' Hide keeps this instance for the next Setup call. Window position and table layout are saved
     ''' only in FormClosing, not here.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonOK.Click
+    Private Sub ButtonOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonOK.Click
         Me.Hide()
     End Sub
 

@@ -54,7 +54,7 @@ Public Class FormTransAdmin
     Const REG_VAL_GLOB_PREF_PATH As String = "GlobalPreferencesPath"
     Const REG_VAL_STD_CULTURE As String = "DefaultCulture"
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormTransAdmin_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' This must run before the registry is read for the preferences path, because it fills
         ' SE_Version, which GetToolsGlobalPath uses to build the key.
@@ -361,7 +361,7 @@ Public Class FormTransAdmin
 
     End Sub
 
-    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSave.Click
+    Private Sub BtnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSave.Click
         Try
             Translations.SaveToXMLFile(True)
         Catch ex As Exception

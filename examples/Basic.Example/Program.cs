@@ -18,7 +18,7 @@ namespace BasicExample
             string dir = AppDomain.CurrentDomain.BaseDirectory;
             string holes = Path.Combine(dir, "Preferences", "Holes.csv");
             string fits = Path.Combine(dir, "Preferences", "FitClasses.txt");
-            string draft = args.Length > 0 ? args[0] : Path.Combine(dir, "Data", "fits.sedraft");
+            string draft = args.Length > 0 ? args[0] : Path.Combine(dir, "Data", "fits.dft");
 
             Console.WriteLine("== clsSEHoles: " + holes);
             var h = new clsSEHoles { HolesFileName = holes };
