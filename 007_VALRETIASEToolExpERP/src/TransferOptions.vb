@@ -219,14 +219,10 @@ Public Class TransferOptions
                 ' reported too.
                 If str.Contains("=") Then
                     translatestring = str.Split("="c)
-                    If translatestring.Length = 2 Then
-                        ' A key that appears twice in TargetFormat is reported, and its first
-                        ' value is kept.
-                        If transferField.Translator.ContainsKey(translatestring(0)) Then
-                            ErrorMessage = String.Format("No valid translate string {0}", str)
-                        Else
-                            transferField.Translator.Add(translatestring(0), translatestring(1))
-                        End If
+                    ' A key that appears twice in TargetFormat is reported as well, and its first
+                    ' value is kept.
+                    If translatestring.Length = 2 AndAlso Not transferField.Translator.ContainsKey(translatestring(0)) Then
+                        transferField.Translator.Add(translatestring(0), translatestring(1))
                     Else
                         ErrorMessage = String.Format("No valid translate string {0}", str)
                     End If

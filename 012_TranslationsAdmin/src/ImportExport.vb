@@ -47,7 +47,8 @@ Module ImportExport
         For Each table As DataTable In ImportDS.Tables
             'check if table.tablename = (category) exists in the translations
             'if not finding category do nothing with the table / data
-            If T.CategoryIndex(table.TableName) >= 0 Then
+            Dim CatIdx As Integer = T.CategoryIndex(table.TableName)
+            If CatIdx >= 0 Then
                 'check language availability
                 For i As Integer = 0 To table.Columns.Count - 1
                     'skip id column
@@ -72,7 +73,7 @@ Module ImportExport
                             ' The table name is the category and row(0) the key. An existing text
                             ' is replaced only when OverwriteTranslations is set.
                             ' Rows of the internal category (ID 0) are the category names.
-                            If If(T.CategoryIndex(table.TableName) = 0,
+                            If If(CatIdx = 0,
                                   T.AddCategoryTranslation(row(0), table.Columns(i).ColumnName, row(i), OverwriteTranslations),
                                   T.AddTranslation(table.TableName, table.Columns(i).ColumnName, row(0), row(i), OverwriteTranslations)) Then
                                 DataUpdated = True
