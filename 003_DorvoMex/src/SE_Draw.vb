@@ -101,7 +101,7 @@ Module SE_Draw
             oDrawingSheet = oDoc.ActiveSheet
         Catch ex As Exception
         End Try
-
+        If oLinearStyles Is Nothing Then Exit Sub
 
         Try
 

@@ -87,6 +87,18 @@ Public Class RndTanTests
         Assert.Equal({"(0.15,0.15)-(0.15,0.1)", "(0.1,0.1)-(0.15,0.1)"}, NewLines(doc))
     End Sub
 
+    <Fact>
+    Public Sub StartingOnADocumentThatIsNoDraftDoesNotFail()
+        Dim file As String = Path.GetTempFileName()
+        IO.File.WriteAllText(file, "part documentnumber=P-1")
+        Dim app As New SEStandIn.Application()
+        Dim tool As New DorvoMex.VALRETIATool()
+        Dim appObj As Object = app
+        Assert.True(tool.InitializeToolEx("en-US", appObj, ""))
+        tool.StartCommand(0, app.Open(file))
+        IO.File.Delete(file)
+    End Sub
+
     Private Shared Function P(x As Double, y As Double) As Point2
         Return New Point2 With {.x = x, .y = y}
     End Function
