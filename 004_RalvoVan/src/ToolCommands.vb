@@ -65,6 +65,7 @@ Friend Class ToolCommands
 
         ' If you've Dim'd it WithEvents, you MUST Set it to Nothing!! 
         RalvoVan.ReleaseCOM(Me.m_SECommand)
+        Me.m_SECommand = Nothing
     End Sub
 
 

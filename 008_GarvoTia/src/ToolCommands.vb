@@ -66,6 +66,7 @@ Class ToolCommands
 
         ' The command should be done
         ReleaseCOM(m_SECommand)
+        m_SECommand = Nothing
 
     End Sub
     Public Sub FormToTop(ByVal Hide As Boolean)
