@@ -242,8 +242,8 @@ Public Class OutputFormatter
         logger.InfoFormat("write to {0}", OOptions.TargetPath)
         If Not System.IO.Directory.Exists(OOptions.TargetPath) Then
             ErrText = "Target directory not found"
-            ' ErrText is set and the collection is returned with no file in it.
-            Return outfiles
+            ' ErrText is set and no collection is returned, so InitOutput fails.
+            Return Nothing
         End If
 
         'analyze the required file output

@@ -132,6 +132,15 @@ Public Class ExpERPTests
     End Sub
 
     <Fact>
+    Public Sub MissingTargetFolderStopsTheExportWithItsMessage()
+        Dim o = Output(ITransferOutputOptions.eOutputMode.OutputIndividual)
+        o.TargetPath = Path.Combine(_Target, "missing")
+        Dim handler As TransferHandler = Nothing
+        Assert.Equal({"Target directory not found"}, Answering(Windows.Forms.DialogResult.OK, Sub() handler = Transfer("bracket.par", o)))
+        Assert.Equal("Target directory not found", handler.ErrorText)
+    End Sub
+
+    <Fact>
     Public Sub PartWithoutIdentifierGivesTheWarningAndNoFile()
         Dim handler = Transfer("noid.par", Output(ITransferOutputOptions.eOutputMode.OutputIndividual))
         Assert.Contains("noid.par has no unique ID", handler.ErrorText)
