@@ -105,4 +105,12 @@ Public Class ProgramOptionsTests
         Assert.Equal({"a"}, back.Items)
         Directory.Delete(dir, True)
     End Sub
+
+    <Fact>
+    Public Sub LoggingAtTheDefaultMaximumLevelWritesNothing()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "setools-log-" & Guid.NewGuid().ToString("N") & ".log")
+        Dim log As New VALRETIA.Framework.IO.Logging(VALRETIA.Framework.IO.Logging.LogMethod.LogToTextfile) With {.LoggingFilename = file}
+        log.WriteLog("Main", 0, "logging is off")
+        Assert.False(IO.File.Exists(file))
+    End Sub
 End Class

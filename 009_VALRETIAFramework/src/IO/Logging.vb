@@ -337,9 +337,9 @@ Namespace IO
          ' The module is stored even when the message is filtered out by level or method.
          mLogModule = sModule
 
-         ' Levels 0 through mLogLevelMax are written, so level 0 messages pass even when
-         ' mLogLevelMax is 0. In LogDebugOnly mode nothing is written at all.
-         If nLevel >= 0 And nLevel <= mLogLevelMax Then
+         ' Levels 0 through mLogLevelMax are written while logging is on (mLogLevelMax above 0).
+         ' In LogDebugOnly mode nothing is written at all.
+         If mLogLevelMax > 0 And nLevel >= 0 And nLevel <= mLogLevelMax Then
             If mLogMethod = LogMethod.LogToTextfile Then
 
                ' The file is opened in Append mode and closed for every message, so no handle
