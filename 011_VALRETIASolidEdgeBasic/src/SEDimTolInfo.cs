@@ -99,7 +99,7 @@ namespace VALRETIA.SolidEdge.Basic
                 bool UseDisplayValue;
                 if (DimDisplTypeWithTolerance(SEDim, out UseDisplayValue))
                     try { GetTolerances(SEDim, ClassReadMode); }
-                    catch { }
+                    catch (Exception ex) { _TolError = ex.Message; _UTolErrorFound = _LTolErrorFound = true; }
             }
         }
         /// <summary>
@@ -119,7 +119,7 @@ namespace VALRETIA.SolidEdge.Basic
                 bool UseDisplayValue;
                 if (DimDisplTypeWithTolerance(SEDim, out UseDisplayValue))
                     try { GetTolerances(SEDim, ToleranceClassReadMode.ReadTolOrHole); }
-                    catch { }
+                    catch (Exception ex) { _TolError = ex.Message; _UTolErrorFound = _LTolErrorFound = true; }
             }
         }
 
@@ -585,16 +585,16 @@ namespace VALRETIA.SolidEdge.Basic
             if (IsUnitTolerance)
             {
                 if (UpperTolText.EndsWith(" mm"))
-                    UpperTolText = "?" + UpperTolText.Substring(0, UpperTolText.Length - 3);
+                    UpperTolText = UpperTolText.Substring(0, UpperTolText.Length - 3);
                 if (LowerTolText.EndsWith(" mm"))
-                    LowerTolText = "?" + LowerTolText.Substring(0, LowerTolText.Length - 3);
+                    LowerTolText = LowerTolText.Substring(0, LowerTolText.Length - 3);
             }
             else
             {
                 if (UpperTolText.EndsWith(" mm"))
-                    UpperTolText = "?" + UpperTolText.Substring(0, UpperTolText.Length - 3);
+                    UpperTolText = UpperTolText.Substring(0, UpperTolText.Length - 3);
                 if (LowerTolText.EndsWith(" mm"))
-                    LowerTolText = "?" + LowerTolText.Substring(0, LowerTolText.Length - 3);
+                    LowerTolText = LowerTolText.Substring(0, LowerTolText.Length - 3);
             }
             if (UpperTolText.EndsWith("°"))
                 UpperTolText = UpperTolText.Substring(0, UpperTolText.Length - 1);

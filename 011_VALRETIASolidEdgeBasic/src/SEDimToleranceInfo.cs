@@ -64,8 +64,10 @@ namespace VALRETIA.SolidEdge.Basic
                     {
                         GetTolerances(SEDim, ClassReadMode);
                     }
-                    catch
+                    catch (Exception ex)
                     {
+                        _TolError = ex.Message;
+                        _UTolErrorFound = _LTolErrorFound = true;
                     }
                 }
             }
@@ -365,8 +367,8 @@ namespace VALRETIA.SolidEdge.Basic
                     UnitName = "ft";
                     return 3.2808399;
                 case (DimLinearUnitConstants.igFractionalInches):
-                    UnitName = "ft";
-                    return 3.2808399;
+                    UnitName = "in";
+                    return 1000 / 25.4;
                 default:
                     UnitName = "mm"; 
                     return 1000;
@@ -377,11 +379,11 @@ namespace VALRETIA.SolidEdge.Basic
             switch (AngUnits)
             {
                 case (DimAngularUnitConstants.igRadians):
-                    UnitName = "°";
-                    return 360 / (Math.PI * 2);
-                case (DimAngularUnitConstants.igGrads):
                     UnitName = "rad";
                     return 1;
+                case (DimAngularUnitConstants.igGrads):
+                    UnitName = "grad";
+                    return 400 / (Math.PI * 2);
                 case (DimAngularUnitConstants.igDegrees):
                     UnitName = "°";
                     return 360 / (Math.PI * 2);
@@ -733,22 +735,22 @@ namespace VALRETIA.SolidEdge.Basic
             {
                 if (UpperTolText.EndsWith(" mm"))
                 {
-                    UpperTolText = "?" + UpperTolText.Substring(0, UpperTolText.Length - 3);
+                    UpperTolText = UpperTolText.Substring(0, UpperTolText.Length - 3);
                 }
                 if (LowerTolText.EndsWith(" mm"))
                 {
-                    LowerTolText = "?" + LowerTolText.Substring(0, LowerTolText.Length - 3);
+                    LowerTolText = LowerTolText.Substring(0, LowerTolText.Length - 3);
                 }
             }
             else
             {
                 if (UpperTolText.EndsWith(" mm"))
                 {
-                    UpperTolText = "?" + UpperTolText.Substring(0, UpperTolText.Length - 3);
+                    UpperTolText = UpperTolText.Substring(0, UpperTolText.Length - 3);
                 }
                 if (LowerTolText.EndsWith(" mm"))
                 {
-                    LowerTolText = "?" + LowerTolText.Substring(0, LowerTolText.Length - 3);
+                    LowerTolText = LowerTolText.Substring(0, LowerTolText.Length - 3);
                 }
             }
             if (UpperTolText.EndsWith("°"))

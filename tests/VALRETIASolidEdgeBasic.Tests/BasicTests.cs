@@ -65,6 +65,41 @@ namespace VALRETIASolidEdgeBasic.Tests
             Assert.Equal(0.02498, shaft.LowerLimit, 9);
         }
 
+        /// <summary>The style's units name the unit and convert the tolerance (given in them) to the limit in metres or radians.</summary>
+        [Theory]
+        [InlineData(FS.DimTypeConstants.igLinearDimension, 0.0254, FS.DimLinearUnitConstants.igFractionalInches, FS.DimAngularUnitConstants.igDegrees, "in", 0.0381)]
+        [InlineData(FS.DimTypeConstants.igAngularDimension, Math.PI / 2, FS.DimLinearUnitConstants.igMillimeters, FS.DimAngularUnitConstants.igRadians, "rad", Math.PI / 2 + 0.5)]
+        [InlineData(FS.DimTypeConstants.igAngularDimension, Math.PI / 2, FS.DimLinearUnitConstants.igMillimeters, FS.DimAngularUnitConstants.igGrads, "grad", Math.PI / 2 + Math.PI / 400)]
+        public void DisplayUnitsScaleTheValueAndNameTheUnit(FS.DimTypeConstants type, double value, FS.DimLinearUnitConstants lin, FS.DimAngularUnitConstants ang, string unit, double upper)
+        {
+            var d = new SEStandIn.Dimension { DimensionType = type, Value = value, DisplayType = FS.DimDispTypeConstants.igDimDispTolerance, PrimaryUpperTolerance = "+0.5", PrimaryLowerTolerance = "-0.5" };
+            ((SEStandIn.DimStyle)d.Style).PrimaryUnits = lin;
+            ((SEStandIn.DimStyle)d.Style).AngularUnits = ang;
+            var t = new SEDimToleranceInfo(d, false);
+            Assert.Equal(unit, t.UnitName);
+            Assert.Equal(upper, t.UpperLimit, 9);
+        }
+
+        [Fact]
+        public void AUnitToleranceWithItsUnitTextIsRead()
+        {
+            SEDimTolInfo.ProcessUnitTolerances = SEDimToleranceInfo.ProcessUnitTolerances = true;
+            var d = new SEStandIn.Dimension { DimensionType = FS.DimTypeConstants.igLinearDimension, Value = 0.05, DisplayType = FS.DimDispTypeConstants.igDimDispUnitTolerance, PrimaryUpperTolerance = "+0.1 mm", PrimaryLowerTolerance = "-0.2 mm" };
+            var tol = new SEDimToleranceInfo(d, false);
+            Assert.False(tol.TolError, tol.TolErrorMessage);
+            Assert.Equal(0.0498, tol.LowerLimit, 9);
+            var old = new SEDimTolInfo(d, false);
+            Assert.False(old.TolError, old.TolErrorMessage);
+            Assert.Equal(50.1, old.UpperLimit, 9);
+        }
+
+        [Fact]
+        public void ATolerancesReadingThatFailsIsAnError()
+        {
+            var d = Fit(0.025, FS.DimDispTypeConstants.igDimDispTolerance, "");
+            Assert.True(new SEDimToleranceInfo(d, false).TolError);
+        }
+
         [Fact]
         public void AClassMissingFromTheFileIsAnError()
         {
